@@ -1,0 +1,330 @@
+// Stand-in for the SDK's managed types that the surveillance code uses: Neurotec.Drawing,
+// Neurotec.Media, Neurotec.Devices, Neurotec.Images, Neurotec.Biometrics and Neurotec.Licensing.
+// Only the members the project calls.
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Linq;
+using Neurotec.Collections.ObjectModel;
+using Neurotec.Engine;
+using Neurotec.Interop;
+
+namespace Neurotec.Drawing
+{
+	/// <summary>A rectangle as the native side lays it out; converts to and from System.Drawing's.</summary>
+	public struct Rectangle
+	{
+		public int X;
+		public int Y;
+		public int Width;
+		public int Height;
+
+		public static implicit operator System.Drawing.Rectangle(Rectangle value)
+		{
+			return new System.Drawing.Rectangle(value.X, value.Y, value.Width, value.Height);
+		}
+
+		public static implicit operator Rectangle(System.Drawing.Rectangle value)
+		{
+			return new Rectangle { X = value.X, Y = value.Y, Width = value.Width, Height = value.Height };
+		}
+
+		public override string ToString()
+		{
+			return ((System.Drawing.Rectangle)this).ToString();
+		}
+	}
+}
+
+namespace Neurotec.Media
+{
+	public enum NMediaType
+	{
+		Audio = 1,
+		Video = 2,
+	}
+
+	public enum NMediaState
+	{
+		Stopped = 0,
+		Paused = 1,
+		Started = 2,
+	}
+
+	/// <summary>Reads the frames of a video file: a multi-frame GIF or TIFF, or a single image.</summary>
+	public sealed class NMediaReader : NObject
+	{
+		private NMediaReader(HNObject handle) : base(handle) { }
+
+		public NMediaReader(string fileName, NMediaType mediaType, bool isUrl)
+			: base(new HNObject(new MediaReaderObj(fileName).NewHandle(), true))
+		{
+		}
+	}
+
+	public class NMediaFormat : NObject
+	{
+		internal NMediaFormat(HNObject handle) : base(handle) { }
+	}
+
+	public sealed class NVideoFormat : NMediaFormat
+	{
+		private NVideoFormat(HNObject handle) : base(handle) { }
+
+		public uint Width
+		{
+			get { return (uint)((FormatObj)Native).Width; }
+		}
+
+		public uint Height
+		{
+			get { return (uint)((FormatObj)Native).Height; }
+		}
+
+		public float FrameRate
+		{
+			get { return (float)((FormatObj)Native).FrameRate; }
+		}
+	}
+}
+
+namespace Neurotec.Devices
+{
+	public class NDevice : NObject
+	{
+		internal NDevice(HNObject handle) : base(handle) { }
+
+		private CameraObj Camera
+		{
+			get { return (CameraObj)Native; }
+		}
+
+		public string DisplayName
+		{
+			get { return ToString(); }
+		}
+
+		public bool IsDisconnectable
+		{
+			get { return Camera.IsDisconnectable; }
+		}
+
+		public bool IsAvailable
+		{
+			get { return Camera.IsAvailable; }
+		}
+	}
+
+	/// <summary>A stand-in camera: it shows the frames of the file it was connected with, looped.</summary>
+	public sealed class NCamera : NDevice
+	{
+		private NCamera(HNObject handle) : base(handle) { }
+	}
+
+	/// <summary>The device plugin the stand-in cameras come from.</summary>
+	public sealed class NPlugin
+	{
+		internal NPlugin() { }
+
+		public string Name
+		{
+			get { return "Stand-in camera (frame file)"; }
+		}
+
+		public override string ToString()
+		{
+			return Name;
+		}
+	}
+
+	public sealed class NDeviceManager : NObject
+	{
+		private static readonly NPlugin plugin = new NPlugin();
+
+		private NDeviceManager(HNObject handle) : base(handle)
+		{
+			Devices = new DeviceCollection(this);
+		}
+
+		private DeviceManagerObj Manager
+		{
+			get { return (DeviceManagerObj)Native; }
+		}
+
+		public DeviceCollection Devices { get; private set; }
+
+		public NPlugin[] Plugins
+		{
+			get { return new[] { plugin }; }
+		}
+
+		/// <summary>Connects a stand-in camera whose frames are in the file the parameters name.</summary>
+		public NDevice ConnectToDevice(NPlugin plugin, string parameters)
+		{
+			if (plugin == null) throw new ArgumentNullException("plugin");
+			if (string.IsNullOrEmpty(parameters)) throw new ArgumentException("The parameters must name the camera's frame file", "parameters");
+			return FromHandle<NDevice>(new HNObject(Manager.Connect(parameters).NewHandle(), true));
+		}
+
+		public void DisconnectFromDevice(NDevice device)
+		{
+			Manager.Disconnect((CameraObj)device.Native);
+		}
+
+		public sealed class DeviceCollection : NObjectReadOnlyCollection<NDevice>
+		{
+			internal DeviceCollection(NDeviceManager owner) : base(owner) { }
+
+			private static List<CameraObj> Devices(HNObject handle)
+			{
+				return ((DeviceManagerObj)handle.Target).Devices;
+			}
+
+			protected override Func<NObject, object> GetObjectToCollection()
+			{
+				return obj => ((NDeviceManager)obj).Devices;
+			}
+
+			protected override int GetNative(HNObject handle, int index, out HNObject hValue)
+			{
+				lock (Devices(handle)) hValue = new HNObject(Devices(handle)[index].NewHandle(), true);
+				return 0;
+			}
+
+			protected override int GetAllNative(HNObject handle, IntPtr arValues, int valuesLength)
+			{
+				throw new NotSupportedException();
+			}
+
+			protected override int GetAllOutNative(HNObject handle, out IntPtr arhValues, out int valueCount)
+			{
+				throw new NotSupportedException();
+			}
+
+			protected override int GetCountNative(HNObject handle, out int value)
+			{
+				lock (Devices(handle)) value = Devices(handle).Count;
+				return 0;
+			}
+
+			protected override int AddCollectionChangedNative(HNObject hObject, HNCallback hCallback)
+			{
+				((DeviceManagerObj)hObject.Target).DevicesChanged.Add(hCallback);
+				return 0;
+			}
+
+			protected override int RemoveCollectionChangedNative(HNObject hObject, HNCallback hCallback)
+			{
+				((DeviceManagerObj)hObject.Target).DevicesChanged.Remove(hCallback);
+				return 0;
+			}
+
+			protected override bool SupportsCollectionChanged
+			{
+				get { return true; }
+			}
+		}
+	}
+}
+
+namespace Neurotec.Images
+{
+	public sealed class NImage : NObject
+	{
+		private NImage(HNObject handle) : base(handle) { }
+
+		internal NImage(Bitmap bitmap) : base(new HNObject(new ImageObj(bitmap).NewHandle(), true)) { }
+
+		internal Bitmap Bitmap
+		{
+			get { return ((ImageObj)Native).Bitmap; }
+		}
+
+		public uint Width
+		{
+			get { return (uint)Bitmap.Width; }
+		}
+
+		public uint Height
+		{
+			get { return (uint)Bitmap.Height; }
+		}
+
+		public Bitmap ToBitmap()
+		{
+			lock (Bitmap) return new Bitmap(Bitmap);
+		}
+
+		public static NImage FromFile(string fileName)
+		{
+			using (var image = Image.FromFile(fileName))
+			{
+				return new NImage(ImageObj.Copy(image));
+			}
+		}
+
+		public static NImage FromBitmap(Bitmap bitmap)
+		{
+			return new NImage(ImageObj.Copy(bitmap));
+		}
+	}
+}
+
+namespace Neurotec.Biometrics
+{
+	public enum NTemplateSize
+	{
+		Compact = 32,
+		Small = 64,
+		Medium = 128,
+		Large = 256,
+	}
+
+	public enum NBiometricStatus
+	{
+		None = 0,
+		Ok = 1,
+		BadObject = 7,
+		TooFewFeatures = 10,
+		ObjectNotFound = 11,
+		InternalError = 999,
+	}
+
+	/// <summary>A subject's face attributes as the engine found them.</summary>
+	public sealed class NLAttributes : NObject
+	{
+		private NLAttributes(HNObject handle) : base(handle) { }
+	}
+
+	public sealed class NLTemplate : NObject
+	{
+		private NLTemplate(HNObject handle) : base(handle) { }
+	}
+
+	public sealed class NFace : NObject
+	{
+		private NFace(HNObject handle) : base(handle) { }
+	}
+
+	/// <summary>Stands for the biometric engine assembly the surveillance wrapper names.</summary>
+	public sealed class NBiometricEngine
+	{
+		private NBiometricEngine() { }
+	}
+}
+
+namespace Neurotec.Licensing
+{
+	/// <summary>Stands for the licence server: it never grants a licence.</summary>
+	public static class NLicense
+	{
+		public static bool ObtainComponents(string address, int port, string components)
+		{
+			return false;
+		}
+
+		public static void ReleaseComponents(string components)
+		{
+		}
+	}
+}
