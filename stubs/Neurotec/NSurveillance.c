@@ -7,6 +7,40 @@
 #include <string.h>
 
 #define FUNCTIONS \
+	F(NsedGetError) \
+	F(NsedGetTraceIndex) \
+	F(NsedGetSourceIndex) \
+	F(NsedGetFrameIndex) \
+	F(NsedGetTimeStamp) \
+	F(NsedGetOriginalImageEx) \
+	F(NsedGetDetectedFaces) \
+	F(NsedGetAttributes) \
+	F(NsedGetAttributesContainsDetails) \
+	F(NsedGetFace) \
+	F(NsedGetRectangle) \
+	F(NsedGetStatus) \
+	F(NsedGetTemplateEx) \
+	F(NsedGetSubjectTemplate) \
+	F(NsedGetSubjectType) \
+	F(NsedGetFaceConfidence) \
+	F(NsedGetPedestrianConfidence) \
+	F(NsedGetMotionDetectionDetails) \
+	F(NsedGetBestMatchResultCount) \
+	F(NsedGetBestMatchResult) \
+	F(NsedGetBestMatchResults) \
+	F(NsedGetRelevantZoneCount) \
+	F(NsedGetRelevantZone) \
+	F(NsedGetRelevantZones) \
+	F(NsedMatchResultGetScore) \
+	F(NsedMatchResultGetId) \
+	F(NsedMotionDetectionDetailsGetRecomendedObjectClass) \
+	F(NsedMotionDetectionDetailsGetArea) \
+	F(NsedMotionDetectionDetailsGetSpeed) \
+	F(NsedMotionDetectionDetailsGetObjectClassCount) \
+	F(NsedMotionDetectionDetailsGetObjectClassAt) \
+	F(NsedMotionDetectionDetailsGetObjectClasses) \
+	F(NsedMotionDetectionDetailsGetObjectClassScore) \
+	F(NNameScorePairDispose) \
 	F(NSurveillanceCreate) \
 	F(NSurveillanceCreateFromConfigurationFileN) \
 	F(NSurveillanceGetDeviceManager) \
@@ -14,6 +48,9 @@
 	F(NSurveillanceRemoveEventEx) \
 	F(NSurveillanceAddIsRunningChanged) \
 	F(NSurveillanceRemoveIsRunningChanged) \
+	F(NSurveillanceStart) \
+	F(NSurveillanceStop) \
+	F(NSurveillanceIsRunning) \
 	F(NSurveillanceAddTemplateN) \
 	F(NSurveillanceRemoveTemplateN) \
 	F(NSurveillanceRemoveAllTemplates) \

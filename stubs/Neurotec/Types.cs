@@ -290,15 +290,86 @@ namespace Neurotec.Biometrics
 		InternalError = 999,
 	}
 
-	/// <summary>A subject's face attributes as the engine found them.</summary>
+	public enum NGender
+	{
+		Unspecified = 0,
+		Male = 1,
+		Female = 2,
+		Unknown = 255,
+	}
+
+	public enum NLExpression
+	{
+		Unspecified = 0,
+		Neutral = 1,
+		Smile = 2,
+		Unknown = 255,
+	}
+
+	[Flags]
+	public enum NLProperties
+	{
+		NotSpecified = 0,
+		Glasses = 1,
+		Blink = 16,
+		MouthOpen = 32,
+		DarkGlasses = 256,
+	}
+
+	public struct NLFeaturePoint
+	{
+		public ushort X;
+		public ushort Y;
+		public byte Confidence;
+	}
+
+	/// <summary>A face's attributes as the engine found them; optional values are 254 when not detected.</summary>
 	public sealed class NLAttributes : NObject
 	{
 		private NLAttributes(HNObject handle) : base(handle) { }
+
+		public NLAttributes() : base(new HNObject(new AttributesObj().NewHandle(), true)) { }
+
+		private AttributesObj A
+		{
+			get { return (AttributesObj)Native; }
+		}
+
+		public Rectangle BoundingRect { get { return A.BoundingRect; } set { A.BoundingRect = value; } }
+		public NLFeaturePoint LeftEyeCenter { get { return A.LeftEyeCenter; } set { A.LeftEyeCenter = value; } }
+		public NLFeaturePoint RightEyeCenter { get { return A.RightEyeCenter; } set { A.RightEyeCenter = value; } }
+		public float Roll { get { return A.Roll; } set { A.Roll = value; } }
+		public float Yaw { get { return A.Yaw; } set { A.Yaw = value; } }
+		public NBiometricStatus Status { get { return A.Status; } }
+		public byte Quality { get { return A["Quality"]; } }
+		public NGender Gender { get { return (NGender)A["Gender"]; } }
+		public byte GenderConfidence { get { return A["GenderConfidence"]; } }
+		public byte Age { get { return A["Age"]; } }
+		public NLExpression Expression { get { return (NLExpression)A["Expression"]; } }
+		public byte ExpressionConfidence { get { return A["ExpressionConfidence"]; } }
+		public NLProperties Properties { get { return (NLProperties)(A["Properties"] == 254 ? 0 : A["Properties"]); } }
+		public byte BlinkConfidence { get { return A["BlinkConfidence"]; } }
+		public byte MouthOpenConfidence { get { return A["MouthOpenConfidence"]; } }
+		public byte GlassesConfidence { get { return A["GlassesConfidence"]; } }
+		public byte DarkGlassesConfidence { get { return A["DarkGlassesConfidence"]; } }
+		public byte EmotionAngerConfidence { get { return A["EmotionAngerConfidence"]; } }
+		public byte EmotionDisgustConfidence { get { return A["EmotionDisgustConfidence"]; } }
+		public byte EmotionFearConfidence { get { return A["EmotionFearConfidence"]; } }
+		public byte EmotionHappinessConfidence { get { return A["EmotionHappinessConfidence"]; } }
+		public byte EmotionNeutralConfidence { get { return A["EmotionNeutralConfidence"]; } }
+		public byte EmotionSadnessConfidence { get { return A["EmotionSadnessConfidence"]; } }
+		public byte EmotionSurpriseConfidence { get { return A["EmotionSurpriseConfidence"]; } }
 	}
 
+	/// <summary>A subject's template; Save gives its bytes, as the watch list takes them.</summary>
 	public sealed class NLTemplate : NObject
 	{
 		private NLTemplate(HNObject handle) : base(handle) { }
+
+		public Neurotec.IO.NBuffer Save()
+		{
+			return new Neurotec.IO.NBuffer(((TemplateObj)Native).Data);
+		}
 	}
 
 	public sealed class NFace : NObject

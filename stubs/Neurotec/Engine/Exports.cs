@@ -198,6 +198,21 @@ namespace Neurotec.Engine
 			return Run(() => O<SurveillanceObj>(h).IsRunningChanged.Remove(O<NativeCallback>(hCallback)));
 		}
 
+		private static int NSurveillanceStart(IntPtr h)
+		{
+			return Run(() => O<SurveillanceObj>(h).Start());
+		}
+
+		private static int NSurveillanceStop(IntPtr h)
+		{
+			return Run(() => O<SurveillanceObj>(h).Stop());
+		}
+
+		private static int NSurveillanceIsRunning(IntPtr h, IntPtr pValue)
+		{
+			return Run(() => Out(pValue, O<SurveillanceObj>(h).IsRunning));
+		}
+
 		private static int NSurveillanceAddTemplateN(IntPtr h, IntPtr hId, IntPtr hTemplate)
 		{
 			return Run(() =>

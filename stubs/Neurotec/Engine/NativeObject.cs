@@ -4,6 +4,7 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
+using System.Reflection;
 using System.Runtime.InteropServices;
 using Neurotec.Collections.ObjectModel;
 using Neurotec.Interop;
@@ -164,6 +165,11 @@ namespace Neurotec.Engine
 				all[0] = hSender;
 				args.CopyTo(all, 1);
 				all[all.Length - 1] = GCHandle.ToIntPtr(param);
+				ParameterInfo[] parameters = Function.Method.GetParameters();
+				for (int i = 0; i < all.Length; i++)
+				{
+					if (parameters[i].ParameterType.IsEnum) all[i] = Enum.ToObject(parameters[i].ParameterType, all[i]);
+				}
 				NResult.Check((int)Function.DynamicInvoke(all));
 			}
 			finally

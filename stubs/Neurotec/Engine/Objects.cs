@@ -72,6 +72,41 @@ namespace Neurotec.Engine
 			}
 		}
 
+		private Worker run;
+
+		public bool IsRunning
+		{
+			get { lock (Events) return run != null; }
+		}
+
+		public void Start()
+		{
+			var started = new Worker(this);
+			lock (Events)
+			{
+				if (run != null) throw new InvalidOperationException("The engine is already running");
+				run = started;
+			}
+			started.Start();
+		}
+
+		/// <summary>Asks the running worker to end; it raises IsRunningChanged when it has.</summary>
+		public void Stop()
+		{
+			lock (Events)
+			{
+				if (run != null) run.Stop();
+			}
+		}
+
+		public void EndRun(Worker ended)
+		{
+			lock (Events)
+			{
+				if (run == ended) run = null;
+			}
+		}
+
 		public void RemoveSourceAt(int index)
 		{
 			lock (Sources)
@@ -240,12 +275,13 @@ namespace Neurotec.Engine
 			{
 				FrameDimension dimension = image.FrameDimensionsList.Select(x => new FrameDimension(x)).FirstOrDefault() ?? FrameDimension.Page;
 				int count = image.GetFrameCount(dimension);
-				byte[] delays = image.PropertyIdList.Contains(0x5100) ? image.GetPropertyItem(0x5100).Value : null;
 				for (int i = 0; i < count; i++)
 				{
 					image.SelectActiveFrame(dimension, i);
 					Bitmap frame = ImageObj.Copy(image);
-					int delay = delays != null && delays.Length >= 4 * (i + 1) ? BitConverter.ToInt32(delays, 4 * i) * 10 : 0;
+					// The delays (1/100 s) come for all frames, or (Mono) for the active frame only.
+					byte[] delays = image.PropertyIdList.Contains(0x5100) ? image.GetPropertyItem(0x5100).Value : new byte[4];
+					int delay = BitConverter.ToInt32(delays, delays.Length >= 4 * (i + 1) ? 4 * i : 0) * 10;
 					result.Add(new KeyValuePair<Bitmap, int>(frame, delay > 0 ? delay : 100));
 				}
 			}
