@@ -205,7 +205,7 @@ Partial Class CountSubjects
         Me.surveillanceView.Size = New System.Drawing.Size(456, 182)
         Me.surveillanceView.TabIndex = 11
         Me.surveillanceView.ZonePoints = CType(resources.GetObject("surveillanceView.ZonePoints"), System.Collections.Generic.List(Of System.Drawing.Point))
-        Me.surveillanceView.ZoneType = Neurotec.Surveillance.NSurveillanceZoneType.Disabled
+        Me.surveillanceView.ZoneType = Neurotec.Surveillance.NSurveillanceZoneType.Tripwire
         '
         'CountSubjects
         '

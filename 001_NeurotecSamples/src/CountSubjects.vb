@@ -74,7 +74,7 @@ Public Partial Class CountSubjects
                 Utilities.ShowError("Failed to create surveillance source using specified camera")
             End If
         ElseIf rbVideo.Checked Then
-            If IO.File.Exists(txtVideo.Text) Then
+            If System.IO.File.Exists(txtVideo.Text) Then
                 Dim reader As New NMediaReader(txtVideo.Text, NMediaType.Video, False)
                 source = New NSurveillanceSource(NSurveillanceTrackingType.Faces, reader)
             Else

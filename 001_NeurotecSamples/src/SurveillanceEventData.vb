@@ -5,7 +5,7 @@ Imports System.Drawing
 Imports System.Linq
 
 ''' <summary>
-''' Holds one event. It owns Image, which only FrameGrabbed sets, and disposes it.
+''' Holds one event. It owns Image, which only ImageCaptured sets, and disposes it.
 ''' </summary>
 Public Class SurveillanceEventData
 	Implements IDisposable
@@ -28,16 +28,16 @@ Public Class SurveillanceEventData
 			' Entries with an error fill only type, time, frame index and error.
 			If EventError Is Nothing Then
 				Select Case e.EventType
-					Case NSurveillanceEventType.FrameGrabbed
+					Case NSurveillanceEventType.ImageCaptured
 						Image = info.GetOriginalImage(False)
-					Case NSurveillanceEventType.SubjectTraceStarted
+					Case NSurveillanceEventType.SubjectAppeared
 
 						Rectangle = info.Rectangle
 						TraceIndex = info.TraceIndex
-					Case NSurveillanceEventType.SubjectTraceUpdated
+					Case NSurveillanceEventType.SubjectTrack
 						Rectangle = info.Rectangle
 						TraceIndex = info.TraceIndex
-					Case NSurveillanceEventType.SubjectTraceFinished
+					Case NSurveillanceEventType.SubjectDisappeared
 
 						TraceIndex = info.TraceIndex
 						' Copies the matches before the details object is disposed.

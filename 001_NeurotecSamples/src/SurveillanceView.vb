@@ -56,7 +56,7 @@ Public Class SurveillanceView
 
 	Public Property ZonePoints() As List(Of Point) = New List(Of Point)()
 
-	Public Property ZoneType() As NSurveillanceZoneType = NSurveillanceZoneType.Line
+	Public Property ZoneType() As NSurveillanceZoneType = NSurveillanceZoneType.Tripwire
 
 #End Region
 
@@ -170,7 +170,7 @@ Public Class SurveillanceView
 				Next i
 
 				' An area needs three points to close the polygon and fill it at alpha 32.
-				If ZoneType = NSurveillanceZoneType.Area AndAlso ZonePoints.Count > 2 Then
+				If ZoneType = NSurveillanceZoneType.Patch AndAlso ZonePoints.Count > 2 Then
 					Dim p1 As Point = ZonePoints(0)
 					Dim p2 As Point = ZonePoints(ZonePoints.Count - 1)
 
@@ -189,13 +189,13 @@ Public Class SurveillanceView
 				g.FillEllipse(Brushes.LightGreen, CSng(_mouse.X), CSng(_mouse.Y), ps.Width,
 					ps.Height)
 				If _mp1 <> -1 AndAlso _mp1 < ZonePoints.Count Then
-					Dim fp As Point = If((ZoneType = NSurveillanceZoneType.Line), ZonePoints(ZonePoints.Count - 1), ZonePoints(_mp1))
+					Dim fp As Point = If((ZoneType = NSurveillanceZoneType.Tripwire), ZonePoints(ZonePoints.Count - 1), ZonePoints(_mp1))
 					Dim mx As Integer = _mouse.X + CInt(Math.Truncate(CSng(Fix(ps.Width / 2f))))
 					Dim my As Integer = _mouse.Y + CInt(Math.Truncate(CSng(Fix(ps.Height / 2f))))
 					Dim px As Integer = fp.X + CInt(Math.Truncate(CSng(Fix(ps.Width / 2f))))
 					Dim py As Integer = fp.Y + CInt(Math.Truncate(CSng(Fix(ps.Height / 2f))))
 					g.DrawLine(pen, px, py, mx, my)
-					If _mp2 <> -1 AndAlso _mp2 < ZonePoints.Count AndAlso ZoneType = NSurveillanceZoneType.Area Then
+					If _mp2 <> -1 AndAlso _mp2 < ZonePoints.Count AndAlso ZoneType = NSurveillanceZoneType.Patch Then
 						px = ZonePoints(_mp2).X + CInt(Math.Truncate(CSng(Fix(ps.Width / 2f))))
 
 						py = ZonePoints(_mp2).Y + CInt(Math.Truncate(CSng(Fix(ps.Height / 2f))))
@@ -214,6 +214,18 @@ Public Class SurveillanceView
 			' Stores image coordinates, not control coordinates.
 			FixPointPosition(e.X, e.Y, x, y)
 			RecalculateSegment(New Point(x, y))
+			Invalidate()
+		End If
+	End Sub
+
+	Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
+		MyBase.OnMouseMove(e)
+		If DrawZones Then
+			' The preview follows the mouse in image coordinates, joined to its nearest points.
+			Dim x As Integer, y As Integer
+			FixPointPosition(e.X, e.Y, x, y)
+			_mouse = New Point(x, y)
+			FindClosestPointPair(_mouse, _mp1, _mp2)
 			Invalidate()
 		End If
 	End Sub
@@ -286,7 +298,7 @@ Public Class SurveillanceView
 		Dim count As Integer = ZonePoints.Count - 1
 		' A line always appends. An area appends until it has three points, then inserts between
 		' the two nearest adjacent points.
-		If ZoneType = NSurveillanceZoneType.Line Then
+		If ZoneType = NSurveillanceZoneType.Tripwire Then
 			index = count + 1
 
 		ElseIf count < 2 Then

@@ -155,6 +155,11 @@ namespace Neurotec.Devices
 
 		public NPlugin[] Plugins
 		{
+			get { return AllPlugins; }
+		}
+
+		internal static NPlugin[] AllPlugins
+		{
 			get { return new[] { plugin }; }
 		}
 
@@ -375,6 +380,20 @@ namespace Neurotec.Biometrics
 	public sealed class NFace : NObject
 	{
 		private NFace(HNObject handle) : base(handle) { }
+	}
+
+	/// <summary>Extracts face templates from still images with the engine's detector and template code.</summary>
+	public static class NLExtractor
+	{
+		/// <summary>The template and attributes of the image's largest face; null when it has none.</summary>
+		public static NLTemplate Extract(Neurotec.Images.NImage image, out NLAttributes attributes)
+		{
+			Neurotec.Engine.Region face = Detector.Largest(image.Bitmap, 0.5);
+			attributes = null;
+			if (face == null) return null;
+			attributes = NObject.FromHandle<NLAttributes>(new HNObject(AttributesObj.Of(face, null, false).NewHandle(), true));
+			return NObject.FromHandle<NLTemplate>(new HNObject(new TemplateObj(face.Template).NewHandle(), true));
+		}
 	}
 
 	/// <summary>Stands for the biometric engine assembly the surveillance wrapper names.</summary>

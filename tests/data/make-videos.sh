@@ -3,7 +3,7 @@
 #   two-subjects.gif  80x60, 10 frames: a red 10x10 square moving right along the top and a
 #                     blue 12x8 one moving left along the bottom.
 #   crossing.gif      80x60, 12 frames: a green 8x8 square moving right across the middle.
-#   face.png          40x40: a single orange 16x20 "face" on white, for enrolment.
+#   face.png          40x40: the red 10x10 square of two-subjects.gif alone on white, for enrolment.
 set -euo pipefail
 cd "$(dirname "$0")"
 frames=()
@@ -18,4 +18,4 @@ for i in $(seq 0 11); do
 	frames+=(\( -size 80x60 xc:white -fill lime -draw "rectangle $x,26 $((x + 7)),33" \))
 done
 convert -delay 2 "${frames[@]}" -loop 0 crossing.gif
-convert -size 40x40 xc:white -fill orange -draw "rectangle 12,10 27,29" face.png
+convert -size 40x40 xc:white -fill red -draw "rectangle 15,15 24,24" face.png
