@@ -202,7 +202,7 @@ namespace Neurotec.Samples
 			this.surveillanceView.Size = new System.Drawing.Size(456, 182);
 			this.surveillanceView.TabIndex = 11;
 			this.surveillanceView.ZonePoints = ((System.Collections.Generic.List<System.Drawing.Point>)(resources.GetObject("surveillanceView.ZonePoints")));
-			this.surveillanceView.ZoneType = Neurotec.Surveillance.NSurveillanceZoneType.Inclusion;
+			this.surveillanceView.ZoneType = Neurotec.Surveillance.NSurveillanceZoneType.Patch;
 			// 
 			// btnRefresh
 			// 

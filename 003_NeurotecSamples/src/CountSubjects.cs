@@ -95,7 +95,7 @@ namespace Neurotec.Samples
 				NCamera camera = cbCameras.SelectedItem as NCamera;
 				if (camera != null)
 				{
-					source = new NSurveillanceSource(NSurveillanceTrackingType.Fast, camera);
+					source = new NSurveillanceSource(NSurveillanceTrackingType.Faces, camera);
 				}
 				else
 				{
@@ -108,7 +108,7 @@ namespace Neurotec.Samples
 				if (File.Exists(path))
 				{
 					NMediaReader mediaReader = new NMediaReader(path, NMediaType.Video, false);
-					source = new NSurveillanceSource(NSurveillanceTrackingType.Fast, mediaReader);
+					source = new NSurveillanceSource(NSurveillanceTrackingType.Faces, mediaReader);
 				}
 				else
 				{
@@ -334,7 +334,7 @@ namespace Neurotec.Samples
 
 		private void OnSubjectAppeared(SurveillanceEventData e)
 		{
-			Subject subject = new Subject(e.TraceIndex);
+			Subject subject = new Subject { Id = e.TraceIndex };
 			subject.Rectangle = e.Rectangle;
 			subject.LastUpdate = e.TimeStamp;
 			surveillanceView.AddSubject(subject);
