@@ -289,5 +289,11 @@ namespace Neurotec.IO
 		{
 			return (byte[])((NativeBuffer)Native).Data.Clone();
 		}
+
+		/// <summary>The address of the bytes, fixed while the buffer lives.</summary>
+		public IntPtr Ptr
+		{
+			get { return ((NativeBuffer)Native).Pin(); }
+		}
 	}
 }

@@ -272,6 +272,52 @@ namespace Neurotec.Images
 		{
 			return new NImage(ImageObj.Copy(bitmap));
 		}
+
+		public NPixelFormat PixelFormat
+		{
+			get { return NPixelFormat.Rgb8U; }
+		}
+
+		/// <summary>The pixels as RGB bytes, each row padded to 4 bytes.</summary>
+		public Neurotec.IO.NBuffer GetPixels()
+		{
+			var pixels = new Pixels(Bitmap);
+			int stride = (pixels.Width * 3 + 3) & ~3;
+			var data = new byte[stride * pixels.Height];
+			for (int y = 0; y < pixels.Height; y++)
+			for (int x = 0; x < pixels.Width; x++)
+			for (int c = 0; c < 3; c++) data[y * stride + 3 * x + c] = pixels.Data[3 * (y * pixels.Width + x) + 2 - c];
+			return new Neurotec.IO.NBuffer(data);
+		}
+	}
+
+	public enum NPixelFormat
+	{
+		Grayscale8U = 0x00301001,
+		Rgb8U = 0x00303001,
+	}
+
+	public static class NImages
+	{
+		private const string Filter = "*.bmp;*.gif;*.jpg;*.jpeg;*.png;*.tif;*.tiff";
+
+		/// <summary>The image file patterns, separated by ';'.</summary>
+		public static string GetOpenFileFilter()
+		{
+			return Filter;
+		}
+
+		public static string GetOpenFileFilterString(bool addAllImage, bool addAllFiles)
+		{
+			string result = "Images (" + Filter + ")|" + Filter;
+			if (addAllImage) result = "All images|" + Filter + "|" + result;
+			return addAllFiles ? result + "|All files (*.*)|*.*" : result;
+		}
+
+		public static NImage RecolorImage(NImage image, NPixelFormat pixelFormat, object palette, object paletteLength)
+		{
+			return NImage.FromBitmap(image.Bitmap);
+		}
 	}
 }
 

@@ -214,30 +214,30 @@ Public Class EventData
         ' rethrow that error.
         If Me.EventError Is Nothing Then
             Select Case eventType
-                Case NSurveillanceEventType.Scene
+                Case NSurveillanceEventType.ImageCaptured
                     Me.Image = details.GetOriginalImage(False)
-                Case NSurveillanceEventType.Face
+                Case NSurveillanceEventType.FacesDetected
                     ' For face events only the bounding rectangles are kept, not the full
                     ' attributes.
                     Me.Faces = (From f As NLAttributes In details.GetDetectedFaces() Select f.BoundingRect).ToArray()
-                Case NSurveillanceEventType.Outline
+                Case NSurveillanceEventType.SubjectAppeared
                     TraceIndex = details.TraceIndex
                     BoundingRectangle = details.Rectangle
                     Me.Image = details.GetOriginalImage(False)
-                    If SubjectType = NSurveillanceTrackingType.Face Then
+                    If SubjectType = NSurveillanceTrackingType.Faces Then
                         Me.Status = details.Status
                         Me.Attributes = details.Attributes
                     End If
-                Case NSurveillanceEventType.Template,
-                     NSurveillanceEventType.EnterFromBackgroundInForeground,
-                     NSurveillanceEventType.LeaveToBackgroundFromForeground,
-                     NSurveillanceEventType.TripWire,
-                     NSurveillanceEventType.Forward,
-                     NSurveillanceEventType.Backward
+                Case NSurveillanceEventType.SubjectTrack,
+                     NSurveillanceEventType.ZoneEnter,
+                     NSurveillanceEventType.ZoneLeave,
+                     NSurveillanceEventType.ZoneCross,
+                     NSurveillanceEventType.ZoneCrossForward,
+                     NSurveillanceEventType.ZoneCrossBackward
                     BoundingRectangle = details.Rectangle
                     TraceIndex = details.TraceIndex
                     Me.Image = details.GetOriginalImage(False)
-                    If SubjectType = NSurveillanceTrackingType.Face Then
+                    If SubjectType = NSurveillanceTrackingType.Faces Then
                         Me.Status = details.Status
                         Me.Attributes = details.Attributes
                         Me.AttributesContainsDetails = details.AttributesContainsDetails
@@ -262,9 +262,9 @@ Public Class EventData
                     End If
                 ' This is the last event for a trace. It brings no image, and face subjects bring
                 ' their final template and matches.
-                Case NSurveillanceEventType.LeaveInBackground
+                Case NSurveillanceEventType.SubjectDisappeared
                     TraceIndex = details.TraceIndex
-                    If SubjectType = NSurveillanceTrackingType.Face Then
+                    If SubjectType = NSurveillanceTrackingType.Faces Then
                         Template = details.GetSubjectTemplate()
                         BestMatches = details.BestMatches.ToArray()
                         If BestMatches.Length > 0 Then
@@ -302,7 +302,7 @@ Public Class EventData
             Throw EventError
         End If
 
-        If EventType <> NSurveillanceEventType.Outline Then
+        If EventType <> NSurveillanceEventType.SubjectAppeared Then
             Throw New InvalidOperationException
         End If
 
@@ -331,9 +331,9 @@ Public Class EventData
             Throw EventError
         End If
 
-        Dim isEntry As Boolean = IsOneOf(Me.EventType, NSurveillanceEventType.TripWire, NSurveillanceEventType.EnterFromBackgroundInForeground, NSurveillanceEventType.LeaveToBackgroundFromForeground, NSurveillanceEventType.Backward, NSurveillanceEventType.Forward)
+        Dim isEntry As Boolean = IsOneOf(Me.EventType, NSurveillanceEventType.ZoneCross, NSurveillanceEventType.ZoneEnter, NSurveillanceEventType.ZoneLeave, NSurveillanceEventType.ZoneCrossBackward, NSurveillanceEventType.ZoneCrossForward)
 
-        If Not IsOneOf(Me.EventType, NSurveillanceEventType.Template, NSurveillanceEventType.LeaveInBackground) AndAlso Not isEntry Then
+        If Not IsOneOf(Me.EventType, NSurveillanceEventType.SubjectTrack, NSurveillanceEventType.SubjectDisappeared) AndAlso Not isEntry Then
             Throw New InvalidOperationException
         End If
 
@@ -350,7 +350,7 @@ Public Class EventData
             si.PedestrianConfidence = Me.PedestrianConfidence
         End If
 
-        If Me.EventType <> NSurveillanceEventType.LeaveInBackground Then
+        If Me.EventType <> NSurveillanceEventType.SubjectDisappeared Then
             If si.FrameIndex < Me.FrameIndex AndAlso Not Me.BoundingRectangle.IsEmpty Then
                 If Me.SubjectType = NSurveillanceTrackingType.MotionDetection OrElse si.FrameIndex < Me.FrameIndex Then
                     Dim rct As New TrackedRectangle
@@ -430,7 +430,7 @@ Public Class EventData
     End Function
     Private Sub UpdateZones(ByVal si As SubjectInfo)
         Select Case Me.EventType
-            Case NSurveillanceEventType.TripWire
+            Case NSurveillanceEventType.ZoneCross
                 ' Insert at the front, then Distinct, which keeps the first occurrence. The list
                 ' stays newest-first with no duplicates, and a repeated crossing moves the zone to
                 ' the front.
@@ -438,22 +438,22 @@ Public Class EventData
                     si.CrossedZones.Insert(0, zone)
                     si.CrossedZones = si.CrossedZones.Distinct().ToList()
                 Next
-            Case NSurveillanceEventType.Backward
+            Case NSurveillanceEventType.ZoneCrossBackward
                 For Each zone As NSurveillanceZone In Me.RelevantZones
                     si.CrossedBackwardZones.Insert(0, zone)
                     si.CrossedBackwardZones = si.CrossedBackwardZones.Distinct().ToList()
                 Next
-            Case NSurveillanceEventType.Forward
+            Case NSurveillanceEventType.ZoneCrossForward
                 For Each zone As NSurveillanceZone In Me.RelevantZones
                     si.CrossedForwardZones.Insert(0, zone)
                     si.CrossedForwardZones = si.CrossedForwardZones.Distinct().ToList()
                 Next
-            Case NSurveillanceEventType.EnterFromBackgroundInForeground 'enter some zone from outside
+            Case NSurveillanceEventType.ZoneEnter 'enter some zone from outside
                 For Each zone As NSurveillanceZone In Me.RelevantZones
                     ' Entering adds the zones without removing duplicates.
                     si.CurrentZones.Insert(0, zone)
                 Next
-            Case NSurveillanceEventType.LeaveToBackgroundFromForeground 'leave some zone
+            Case NSurveillanceEventType.ZoneLeave 'leave some zone
                 For Each zone As NSurveillanceZone In Me.RelevantZones
                     ' Remove drops only the first matching entry from the current zones.
                     si.CurrentZones.Remove(zone)

@@ -257,12 +257,13 @@ Public Class SurveillanceConfig
         FaceRecords = New FaceRecordCollection(dbFile)
         Synchronization = New DbSynchronizer(String.Empty, 0)
         AddHandler Synchronization.OnRecordAdded, AddressOf SynchronizationOnRecordAdded
+        AddHandler Synchronization.OnRecordsRemoved, AddressOf SynchronizationOnRecordsRemoved
         Zones = New ZoneDictionary()
         ' Templates are loaded from the records just opened before the settings are applied.
         InitSurveillanceTemplates(SurveillanceFromSources)
         ResetSettings(False)
         For Each device As NDevice In Me.SurveillanceFromSources.DeviceManager.Devices
-            AllSources.Add(New NSurveillanceSource(NSurveillanceTrackingType.BestShot, CType(device, NCamera)))
+            AllSources.Add(New NSurveillanceSource(NSurveillanceTrackingType.Faces, CType(device, NCamera)))
         Next device
     End Sub
 
@@ -304,7 +305,7 @@ Public Class SurveillanceConfig
             For Each item As Object In e.NewItems
                 Dim source As New NSurveillanceSource()
                 source.Camera = CType(item, NCamera)
-                source.TrackingType = NSurveillanceTrackingType.BestShot
+                source.TrackingType = NSurveillanceTrackingType.Faces
                 AllSources.Add(source)
             Next item
         ElseIf e.[Action] = NotifyCollectionChangedAction.Remove Then
@@ -371,7 +372,7 @@ Public Class SurveillanceConfig
         Dim k As Integer = 0
         Dim camerasNode As XmlNode = doc.SelectSingleNode("SurveillanceConfig/Cameras")
         For Each source As NSurveillanceSource In SurveillanceFromConfig.Sources
-            If source.TrackingType = NSurveillanceTrackingType.NamedCamera AndAlso source.Zones.Count > 0 Then
+            If source.TrackingType = NSurveillanceTrackingType.MotionDetection AndAlso source.Zones.Count > 0 Then
                 ' Config camera nodes are matched to sources by position, so k advances for every
                 ' source, not only NamedCamera ones. The Cameras children must follow the same
                 ' order as SurveillanceFromConfig.Sources.

@@ -24,7 +24,7 @@ Namespace Code
 #Region "Constructor"
 
 		Public Sub New()
-			Me.Type = Neurotec.Surveillance.NSurveillanceZoneType.Alarm
+			Me.Type = Neurotec.Surveillance.NSurveillanceZoneType.Patch
 			Me.Points = New System.Drawing.Point() {
 				New System.Drawing.Point(100, 100),
 				New System.Drawing.Point(100, 150),
@@ -171,7 +171,7 @@ Namespace Code
 			If Points.Length <= 1 Then
 				Return
 			End If
-			If Type = Neurotec.Surveillance.NSurveillanceZoneType.Alarm AndAlso FillZone Then
+			If Type = Neurotec.Surveillance.NSurveillanceZoneType.Patch AndAlso FillZone Then
 				' The bounds are computed once and then reused on every later call.
 				If Not _bounds.HasValue Then
 					_bounds = GetBounds(Points)
@@ -180,9 +180,9 @@ Namespace Code
 			Else
 				' Alarm zones are drawn as a closed loop and counting lines as an open strip. The
 				' outline is always opaque.
-				PaintLines(Points, Color, 255, Type = Neurotec.Surveillance.NSurveillanceZoneType.Alarm)
+				PaintLines(Points, Color, 255, Type = Neurotec.Surveillance.NSurveillanceZoneType.Patch)
 
-				If Type = Neurotec.Surveillance.NSurveillanceZoneType.CountingLine Then
+				If Type = Neurotec.Surveillance.NSurveillanceZoneType.Tripwire Then
 
 					If Access = ZoneAccess.AllowCrossBackwards OrElse Access = ZoneAccess.AllowCrossForward Then
 						Dim forward As Boolean = (Access = ZoneAccess.AllowCrossForward)
@@ -235,7 +235,7 @@ Namespace Code
 				Return
 			End If
 
-			If Type = Neurotec.Surveillance.NSurveillanceZoneType.Alarm AndAlso FillZone Then
+			If Type = Neurotec.Surveillance.NSurveillanceZoneType.Patch AndAlso FillZone Then
 				Using brush = New SolidBrush(System.Drawing.Color.FromArgb(alpha, Color))
 					g.FillPolygon(brush, Points)
 				End Using
@@ -243,12 +243,12 @@ Namespace Code
 				Using pen = New Pen(Color)
 					g.DrawLines(pen, Points)
 					' With only two points, the closing line would redraw the single segment.
-					If Type = Neurotec.Surveillance.NSurveillanceZoneType.Alarm AndAlso Points.Length > 2 Then
+					If Type = Neurotec.Surveillance.NSurveillanceZoneType.Patch AndAlso Points.Length > 2 Then
 						g.DrawLine(pen, Points.First(), Points.Last())
 					End If
 				End Using
 
-				If Type = Neurotec.Surveillance.NSurveillanceZoneType.CountingLine Then
+				If Type = Neurotec.Surveillance.NSurveillanceZoneType.Tripwire Then
 					If Access = ZoneAccess.AllowCrossBackwards OrElse Access = ZoneAccess.AllowCrossForward Then
 						Dim forward As Boolean = (Access = ZoneAccess.AllowCrossForward)
 

@@ -182,7 +182,7 @@ Partial Public Class MainForm
 					 String.Format("Rectangle: at ({0};{1}), width={2}, height={3}", rect.X, rect.Y, _
 					   rect.Width, rect.Height)
 				Dim confidenceNode As New SimpleTreeNode() With {.Name = "Confidence"}
-				If data.SubjectType = NSurveillanceTrackingType.Face Then
+				If data.SubjectType = NSurveillanceTrackingType.Faces Then
 					confidenceNode.Text = String.Format("FaceConfidence: {0}", data.FaceConfidence)
 				Else
 					confidenceNode.Text = String.Format("PedestrianConfidence: {0}", data.PedestrianConfidence)
@@ -243,7 +243,7 @@ Partial Public Class MainForm
 					Continue For
 				End If
 				Dim timestamp = evntData.TimeStamp
-				If evntData.SubjectType = NSurveillanceTrackingType.Face Then
+				If evntData.SubjectType = NSurveillanceTrackingType.Faces Then
 					node.Nodes("Confidence").Text = _
 					 String.Format("FaceConfidence: {0}", evntData.FaceConfidence)
 				Else
@@ -303,7 +303,7 @@ Partial Public Class MainForm
 				Dim timestampNode As SimpleTreeNode = New SimpleTreeNode(String.Format("TimeStamp: {0}", timestamp))
 				Dim disappearedNode = New SimpleTreeNode(String.Format("disappeared at {0}", timestamp), New SimpleTreeNode() {timestampNode})
 
-				If evntData.SubjectType = NSurveillanceTrackingType.Face Then
+				If evntData.SubjectType = NSurveillanceTrackingType.Faces Then
 					disappearedNode.Nodes.Add(CreateBestMatchesNode(evntData.BestMatches))
 
 					If subject.Template IsNot Nothing Then
@@ -692,6 +692,20 @@ Partial Public Class MainForm
 		End Try
 	End Sub
 
+	''' <summary>
+	''' Stops a running engine and waits until its run has ended, so it can be configured or
+	''' started again at once. Its handlers only post to this thread, so the wait cannot block them.
+	''' </summary>
+	Private Sub StopSurveillance()
+		Dim surveillance As NSurveillance = If(_config IsNot Nothing, _config.Surveillance, Nothing)
+		If surveillance IsNot Nothing AndAlso surveillance.IsRunning Then
+			surveillance.Stop()
+			While surveillance.IsRunning
+				System.Threading.Thread.Sleep(10)
+			End While
+		End If
+	End Sub
+
 	Private Sub CheckNodeCount(ByVal maxCount As Integer)
 		' nodeCount is how many nodes exceed maxCount. For example, 120 nodes with maxCount 100
 		' gives 20, and anything at or under the limit gives 0. Only disappeared subjects are
@@ -920,7 +934,7 @@ Partial Public Class MainForm
 
 		list.Add(New SimpleTreeNode() With {.Name = "FrameIndex"})
 
-		If type = NSurveillanceTrackingType.Pedestrian Then
+		If type = NSurveillanceTrackingType.MotionDetection Then
 			list.Add(New SimpleTreeNode() With {.Name = "Rectangle"})
 			list.Add(New SimpleTreeNode() With {.Name = "Speed"})
 			list.Add(New SimpleTreeNode() With {.Name = "Area"})
@@ -942,9 +956,9 @@ Partial Public Class MainForm
 		 String.Format("FrameIndex: {0}", frameIndex)
 
 		Select Case si.Type
-			Case NSurveillanceTrackingType.Face
+			Case NSurveillanceTrackingType.Faces
 				FillSubjectTrackNodeFaces(node, si)
-			Case NSurveillanceTrackingType.Pedestrian
+			Case NSurveillanceTrackingType.MotionDetection
 				FillSubjectTrackNodeMotion(node, si)
 			Case Else
 				' Other subject types throw; the calling handler catches this and shows a message.

@@ -25,7 +25,7 @@ Public Partial Class SourcesPanel
 		InitializeComponent()
 		dataGridViewSources.AutoGenerateColumns = False
 		ColumnTrackingType.ValueType = GetType(NSurveillanceTrackingType)
-		ColumnTrackingType.DataSource = New Object() {NSurveillanceTrackingType.Track, NSurveillanceTrackingType.Detect}
+		ColumnTrackingType.DataSource = New Object() {NSurveillanceTrackingType.MotionDetection, NSurveillanceTrackingType.Faces}
 		ColumnFormat.ValueType = GetType(NMediaFormat)
 	End Sub
 

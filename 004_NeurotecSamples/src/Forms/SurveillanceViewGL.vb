@@ -164,7 +164,7 @@ Partial Public Class SurveillanceViewGL
 		Public Sub New(width As Integer, heigth As Integer)
 			_bmp = New Bitmap(width, heigth, Imaging.PixelFormat.Format32bppArgb)
 			_graphics = Graphics.FromImage(_bmp)
-			_graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
+			_graphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
 			_width = width
 			_height = heigth
 			_texture = GL.GenTexture()
@@ -622,7 +622,7 @@ Partial Public Class SurveillanceViewGL
 		End Using
 		For Each si As SubjectInfo In scene.Subjects.Values
 			Dim t As NSurveillanceTrackingType = si.Type
-			If t = NSurveillanceTrackingType.Face Then
+			If t = NSurveillanceTrackingType.Faces Then
 				PaintFacesSubject(data, si)
 			ElseIf t = NSurveillanceTrackingType.MotionDetection AndAlso (Not si.Disappeared) Then
 				PaintMotionDetectionSubject(data, si)

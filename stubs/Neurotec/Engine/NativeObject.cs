@@ -63,6 +63,11 @@ namespace Neurotec.Engine
 			}
 		}
 
+		/// <summary>Releases what the object holds when its last reference goes.</summary>
+		protected virtual void Free()
+		{
+		}
+
 		public static NativeObject FromHandle(IntPtr handle)
 		{
 			if (handle == IntPtr.Zero) return null;
@@ -74,7 +79,9 @@ namespace Neurotec.Engine
 			NativeObject target = FromHandle(handle);
 			lock (target)
 			{
-				if (--target.references == 0) target.gcHandle.Free();
+				if (--target.references > 0) return;
+				target.gcHandle.Free();
+				target.Free();
 			}
 		}
 	}
@@ -101,11 +108,27 @@ namespace Neurotec.Engine
 			Data = data;
 		}
 
+		private GCHandle pinned;
+
 		public byte[] Data { get; private set; }
 
 		public override Type WrapperType
 		{
 			get { return typeof(Neurotec.IO.NBuffer); }
+		}
+
+		public IntPtr Pin()
+		{
+			lock (this)
+			{
+				if (!pinned.IsAllocated) pinned = GCHandle.Alloc(Data, GCHandleType.Pinned);
+				return pinned.AddrOfPinnedObject();
+			}
+		}
+
+		protected override void Free()
+		{
+			if (pinned.IsAllocated) pinned.Free();
 		}
 	}
 
