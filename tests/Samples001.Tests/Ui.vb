@@ -39,8 +39,8 @@ Friend Module Ui
 	End Function
 
 	''' <summary>
-	''' While in use, closes each message box as it opens, keeping its text, and hands any other
-	''' new modal form to the answer given.
+	''' While in use, answers each message box as it opens (closes it, or gives MessageResult),
+	''' keeping its text, and hands any other new modal form to the answer given.
 	''' </summary>
 	Friend NotInheritable Class Dialogs
 		Implements IDisposable
@@ -49,6 +49,8 @@ Friend Module Ui
 		Private ReadOnly _answer As Action(Of Form)
 		Private ReadOnly _known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form)())
 		Public ReadOnly Messages As New List(Of String)()
+		Public MessageResult As DialogResult = DialogResult.None
+		Private _error As Exception
 
 		Public Sub New(Optional ByVal answer As Action(Of Form) = Nothing)
 			_answer = answer
@@ -61,15 +63,32 @@ Friend Module Ui
 				If Not form.Modal OrElse Not _known.Add(form) Then Continue For
 				If form.GetType().Name = "MessageBoxForm" Then
 					Messages.Add(Field(Of String)(form, "msgbox_text"))
-					form.Close()
+					If MessageResult = DialogResult.None Then
+						form.Close()
+					Else
+						form.DialogResult = MessageResult
+					End If
 				ElseIf _answer IsNot Nothing Then
-					_answer(form)
+					' Posted, so that a dialog the answer opens meets this timer again.
+					form.BeginInvoke(New Action(Of Form)(AddressOf Answer), form)
 				End If
 			Next
 		End Sub
 
+		''' <summary>
+		''' A failing answer is kept, and Dispose rethrows it, so that the test fails with it.
+		''' </summary>
+		Private Sub Answer(ByVal form As Form)
+			Try
+				_answer(form)
+			Catch ex As Exception
+				If _error Is Nothing Then _error = ex
+			End Try
+		End Sub
+
 		Public Sub Dispose() Implements IDisposable.Dispose
 			_timer.Dispose()
+			If _error IsNot Nothing Then Throw New InvalidOperationException("An answer to a dialog failed", _error)
 		End Sub
 	End Class
 End Module

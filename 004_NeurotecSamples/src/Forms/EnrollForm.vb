@@ -38,7 +38,7 @@ Namespace Forms
 		Private Sub EnrollFormShown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
 			For Each fileName As String In Files
 				Dim item As ListViewItem = lvResults.Items.Add(fileName)
-				Application.DoEvents()
+				lvResults.Update()
 				item.SubItems.Add(Enroll(fileName))
 			Next
 			btnClose.Enabled = True
