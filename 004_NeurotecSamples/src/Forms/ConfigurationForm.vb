@@ -57,8 +57,9 @@ Namespace Forms
 		End Sub
 
 		Private Sub ConfigurationFormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+			' The panel stops following the sources, which outlive this dialog.
+			sourcesPanel.Config = Nothing
 			If DialogResult <> DialogResult.OK AndAlso _created Then
-				sourcesPanel.Config = Nothing
 				Config.Dispose()
 				Config = Nothing
 			End If
