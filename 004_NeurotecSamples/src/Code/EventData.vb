@@ -293,7 +293,7 @@ Public Class EventData
     Public Property RecomendedObjectClassScore As Byte
     Public Property Scores() As Global.System.Collections.Generic.KeyValuePair(Of String, Byte)()
     ''' <summary>
-    ''' Only an Outline event may start a new subject. Later events update it through
+    ''' Only a SubjectAppeared event may start a new subject. Later events update it through
     ''' UpdatedSubjectInfo.
     ''' </summary>
     Public Function CreateSubjectInfo() As SubjectInfo
@@ -372,7 +372,7 @@ Public Class EventData
                     si.ObjectArea = Me.ObjectArea
                     si.ObjectSpeed = Me.ObjectSpeed
                 End If
-                ' Zone events update zone lists only. Template events supply the current
+                ' Zone events update zone lists only. SubjectTrack events supply the current
                 ' attributes.
                 If isEntry Then
                     UpdateZones(si)

@@ -374,7 +374,7 @@ Public Class SurveillanceConfig
         For Each source As NSurveillanceSource In SurveillanceFromConfig.Sources
             If source.TrackingType = NSurveillanceTrackingType.MotionDetection AndAlso source.Zones.Count > 0 Then
                 ' Config camera nodes are matched to sources by position, so k advances for every
-                ' source, not only NamedCamera ones. The Cameras children must follow the same
+                ' source, not only MotionDetection ones. The Cameras children must follow the same
                 ' order as SurveillanceFromConfig.Sources.
                 Dim cameraNode As XmlNode = camerasNode.ChildNodes(k)
                 Dim zonesNode As XmlNode = cameraNode.SelectSingleNode("Zones")

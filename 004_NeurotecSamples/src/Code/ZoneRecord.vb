@@ -178,7 +178,7 @@ Namespace Code
 				End If
 				FillPolygonGL(Points, Color, alpha, _bounds.Value)
 			Else
-				' Alarm zones are drawn as a closed loop and counting lines as an open strip. The
+				' Patch zones are drawn as a closed loop and tripwires as an open strip. The
 				' outline is always opaque.
 				PaintLines(Points, Color, 255, Type = Neurotec.Surveillance.NSurveillanceZoneType.Patch)
 

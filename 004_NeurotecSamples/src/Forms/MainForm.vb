@@ -251,7 +251,7 @@ Partial Public Class MainForm
 					 String.Format("PedestrianConfidence: {0}", evntData.PedestrianConfidence)
 				End If
 				' The Track node is created on the first track event, with children that depend on
-				' the subject type. Only pedestrians get the "Zones" and "Scores" children that
+				' the subject type. Only motion-detection subjects get the "Zones" and "Scores" children that
 				' later code looks up by name.
 				Dim trackNode As SimpleTreeNode = node.Nodes("Track")
 
