@@ -280,11 +280,6 @@ namespace Neurotec.IO
 
 		public NBuffer(byte[] value) : base(new HNObject(new NativeBuffer((byte[])value.Clone()).NewHandle(), true)) { }
 
-		public long Size
-		{
-			get { return ((NativeBuffer)Native).Data.Length; }
-		}
-
 		public byte[] ToArray()
 		{
 			return (byte[])((NativeBuffer)Native).Data.Clone();

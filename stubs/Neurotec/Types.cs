@@ -70,21 +70,6 @@ namespace Neurotec.Media
 	public sealed class NVideoFormat : NMediaFormat
 	{
 		private NVideoFormat(HNObject handle) : base(handle) { }
-
-		public uint Width
-		{
-			get { return (uint)((FormatObj)Native).Width; }
-		}
-
-		public uint Height
-		{
-			get { return (uint)((FormatObj)Native).Height; }
-		}
-
-		public float FrameRate
-		{
-			get { return (float)((FormatObj)Native).FrameRate; }
-		}
 	}
 }
 
@@ -97,11 +82,6 @@ namespace Neurotec.Devices
 		private CameraObj Camera
 		{
 			get { return (CameraObj)Native; }
-		}
-
-		public string DisplayName
-		{
-			get { return ToString(); }
 		}
 
 		public bool IsDisconnectable
@@ -293,7 +273,6 @@ namespace Neurotec.Images
 
 	public enum NPixelFormat
 	{
-		Grayscale8U = 0x00301001,
 		Rgb8U = 0x00303001,
 	}
 
@@ -390,7 +369,6 @@ namespace Neurotec.Biometrics
 		public NLFeaturePoint LeftEyeCenter { get { return A.LeftEyeCenter; } set { A.LeftEyeCenter = value; } }
 		public NLFeaturePoint RightEyeCenter { get { return A.RightEyeCenter; } set { A.RightEyeCenter = value; } }
 		public float Roll { get { return A.Roll; } set { A.Roll = value; } }
-		public float Yaw { get { return A.Yaw; } set { A.Yaw = value; } }
 		public NBiometricStatus Status { get { return A.Status; } }
 		public byte Quality { get { return A["Quality"]; } }
 		public NGender Gender { get { return (NGender)A["Gender"]; } }

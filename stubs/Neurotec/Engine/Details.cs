@@ -43,7 +43,6 @@ namespace Neurotec.Engine
 		public NLFeaturePoint LeftEyeCenter;
 		public NLFeaturePoint RightEyeCenter;
 		public float Roll;
-		public float Yaw;
 		public NBiometricStatus Status = NBiometricStatus.Ok;
 		public readonly Dictionary<string, int> Values = new Dictionary<string, int>();
 

@@ -232,11 +232,6 @@ namespace Neurotec.Engine
 			}
 		}
 
-		public int Count
-		{
-			get { lock (items) return items.Count; }
-		}
-
 		/// <summary>Calls each callback registered now, in order; a failing one does not stop the others.</summary>
 		public Exception Invoke(NativeObject sender, params object[] args)
 		{

@@ -114,11 +114,10 @@ namespace Neurotec.Engine
 			var pixels = new Pixels(frame.Key);
 			var image = new ImageObj(ImageObj.Copy(frame.Key));
 			List<Region> regions = Detector.Detect(pixels, Detector.Threshold(properties.Get<double>("MotionDetection.Sensitivity")));
-			bool faces = (s.Source.TrackingType & Faces) != 0;
 			Func<DetailsObj> details = () => new DetailsObj { SourceIndex = s.Index, FrameIndex = s.FrameIndex, TimeStamp = time, OriginalImage = image };
 
 			Raise(EventType.ImageCaptured, details());
-			if (faces)
+			if (SubjectType(s.Source) == Faces)
 			{
 				DetailsObj detected = details();
 				detected.DetectedFaces = regions.Select(r => AttributesObj.Of(r, properties, false)).ToArray();
@@ -172,9 +171,8 @@ namespace Neurotec.Engine
 		{
 			d.TraceIndex = track.Trace;
 			d.Rectangle = region.Bounds;
-			bool faces = (s.Source.TrackingType & Faces) != 0;
-			d.SubjectType = faces ? Faces : MotionDetection;
-			if (faces)
+			d.SubjectType = SubjectType(s.Source);
+			if (d.SubjectType == Faces)
 			{
 				d.Attributes = AttributesObj.Of(region, engine.Properties, details);
 				d.AttributesContainsDetails = details;
@@ -187,6 +185,12 @@ namespace Neurotec.Engine
 			}
 		}
 
+		/// <summary>Faces when the source tracks faces, else MotionDetection.</summary>
+		private static int SubjectType(SourceObj source)
+		{
+			return (source.TrackingType & Faces) != 0 ? Faces : MotionDetection;
+		}
+
 		private void EndSubjects(SourceRun s, List<Track> ended)
 		{
 			foreach (Track track in ended)
@@ -196,7 +200,7 @@ namespace Neurotec.Engine
 				{
 					SourceIndex = s.Index, FrameIndex = s.FrameIndex, TimeStamp = track.Time, TraceIndex = track.Trace,
 					Rectangle = track.Region.Bounds, Template = new TemplateObj(track.Best.Template),
-					SubjectType = (s.Source.TrackingType & Faces) != 0 ? Faces : MotionDetection,
+					SubjectType = SubjectType(s.Source),
 				};
 				if (d.SubjectType == Faces)
 				{
