@@ -133,11 +133,6 @@ namespace Neurotec.Devices
 
 		public DeviceCollection Devices { get; private set; }
 
-		public NPlugin[] Plugins
-		{
-			get { return AllPlugins; }
-		}
-
 		internal static NPlugin[] AllPlugins
 		{
 			get { return new[] { plugin }; }

@@ -54,7 +54,7 @@ Public Class TabTests
 			Dim view As SurveillanceView = Field(Of SurveillanceView)(tab, "surveillanceView")
 			Invoke(tab, "SetVideo", Data("crossing.gif"))
 			Click(tab, "btnDrawZone")
-			' A line from the bottom to the top of the frame: the subject crosses it left to right.
+			' A line from the bottom to the top of the frame: the subject crosses it left to right, against its arrow.
 			ClickImagePoint(view, 40, 55)
 			ClickImagePoint(view, 40, 5)
 			Assert.Equal({New Point(40, 55), New Point(40, 5)}, view.ZonePoints)
@@ -63,7 +63,7 @@ Public Class TabTests
 			Dim events As String() = Field(Of ListBox)(tab, "lbZoneEvents").Items.Cast(Of String)().ToArray()
 			Assert.Equal(2, events.Length)
 			Assert.EndsWith("ZoneCross: subject 0, zone Line", events(0))
-			Assert.EndsWith("ZoneCrossForward: subject 0, zone Line", events(1))
+			Assert.EndsWith("ZoneCrossBackward: subject 0, zone Line", events(1))
 		End Using
 	End Sub
 

@@ -69,7 +69,7 @@ Public Class RunTests
 	Public Sub AConfigurationFileBringsItsSourcesZonesAndProperties()
 		Dim config As String = Path.Combine(TempDirectory, "config.xml")
 		File.WriteAllText(config, String.Format("<SurveillanceConfig><Cameras><Camera Video=""{0}"" TrackingType=""MotionDetection""><Zones>" &
-			"<Zone Id=""gate"" Type=""Tripwire"" Access=""AllowCrossBackwards""><Point X=""40"" Y=""59""/><Point X=""40"" Y=""0""/></Zone>" &
+			"<Zone Id=""gate"" Type=""Tripwire"" Access=""AllowCrossBackwards""><Point X=""40"" Y=""0""/><Point X=""40"" Y=""59""/></Zone>" &
 			"</Zones></Camera></Cameras><SurveillanceProperties>Matching.Threshold=42</SurveillanceProperties></SurveillanceConfig>", Data("crossing.gif")))
 		Using dialogs As New Dialogs(Sub(f)
 										 If TypeOf f Is ConfigurationForm Then

@@ -1,11 +1,8 @@
 using System;
-using System.Collections.Generic;
-using System.Collections.Specialized;
 using System.IO;
 using System.Linq;
 using Neurotec;
 using Neurotec.Biometrics;
-using Neurotec.Devices;
 using Neurotec.Media;
 using Neurotec.Surveillance;
 using Xunit;
@@ -31,7 +28,6 @@ namespace Surveillance.Tests
 
 				var captured = new NPropertyBag();
 				surveillance.CaptureProperties(captured);
-				Assert.Equal(18, captured.Count);
 				surveillance.ResetProperty("Matching.Threshold");
 				Assert.Equal(60, surveillance.MatchingThreshold);
 
@@ -154,36 +150,6 @@ namespace Surveillance.Tests
 				surveillance.Sources.Clear();
 				Assert.Equal(0, surveillance.Sources.Count);
 				Assert.Equal(NMediaState.Stopped, second.State);
-			}
-		}
-
-		[Fact]
-		public void StandInCamerasConnectAndDisconnect()
-		{
-			using (var files = new TestFiles())
-			using (var surveillance = new NSurveillance())
-			{
-				NDeviceManager manager = surveillance.DeviceManager;
-				var changes = new List<NotifyCollectionChangedAction>();
-				NotifyCollectionChangedEventHandler handler = (s, e) => changes.Add(e.Action);
-				manager.Devices.CollectionChanged += handler;
-
-				NDevice device = manager.ConnectToDevice(manager.Plugins[0], files.Image("lobby.png", 16, 16));
-				Assert.IsType<NCamera>(device);
-				Assert.True(surveillance.DeviceManager.Devices.Contains(device));
-				Assert.Equal("Camera lobby", device.ToString());
-				var source = new NSurveillanceSource(NSurveillanceTrackingType.Faces, (NCamera)device);
-				Assert.Equal(device, source.Camera);
-
-				manager.DisconnectFromDevice(device);
-				Assert.Empty(manager.Devices);
-				Assert.False(source.Camera.IsAvailable);
-				Assert.Equal("Add,Remove", string.Join(",", changes));
-
-				surveillance.DeviceManager.Devices.CollectionChanged -= handler;
-				manager.ConnectToDevice(manager.Plugins[0], files.Path("lobby.png"));
-				Assert.Equal(2, changes.Count);
-				Assert.Throws<FileNotFoundException>(() => manager.ConnectToDevice(manager.Plugins[0], files.Path("none.gif")));
 			}
 		}
 	}

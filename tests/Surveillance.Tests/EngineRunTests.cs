@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Threading;
 using Neurotec.Devices;
+using Neurotec.Gui;
 using Neurotec.Media;
 using Neurotec.Surveillance;
 using Xunit;
@@ -87,6 +88,8 @@ namespace Surveillance.Tests
 			using (var surveillance = new NSurveillance())
 			{
 				NSurveillanceSource source = Video("two-subjects.gif", NSurveillanceTrackingType.Faces);
+				var capturing = new List<NMediaState>();
+				source.IsCapturingChanged += (sender, e) => capturing.Add(((NSurveillanceSource)sender).State);
 				surveillance.Sources.Add(source);
 				List<Event> events = Run(surveillance);
 
@@ -106,7 +109,7 @@ namespace Surveillance.Tests
 				Event[] disappeared = Of(events, NSurveillanceEventType.SubjectDisappeared).ToArray();
 				Assert.Equal(new[] { 0, 1 }, disappeared.Select(e => e.Trace));
 				Assert.All(disappeared, e => Assert.Equal(192, e.Template.Length));
-				Assert.Equal(NMediaState.Stopped, source.State);
+				Assert.Equal("Started,Stopped", string.Join(",", capturing));
 				Assert.False(surveillance.IsRunning);
 			}
 		}
@@ -148,18 +151,23 @@ namespace Surveillance.Tests
 				var up = new NSurveillanceZone { Id = "up", Type = NSurveillanceZoneType.Tripwire };
 				up.Points.Add(new Point(40, 59));
 				up.Points.Add(new Point(40, 0));
+				// The square's centre steps 38, 44, 50: it lands on this line, then leaves it.
+				var onto = new NSurveillanceZone { Id = "onto", Type = NSurveillanceZoneType.Tripwire };
+				onto.Points.Add(new Point(44, 0));
+				onto.Points.Add(new Point(44, 59));
 				source.Zones.Add(patch);
 				source.Zones.Add(down);
 				source.Zones.Add(up);
+				source.Zones.Add(onto);
 				surveillance.Sources.Add(source);
 				List<Event> events = Run(surveillance);
 
 				Func<NSurveillanceEventType, string> zones = type => string.Join(",", Of(events, type).SelectMany(e => e.Zones));
 				Assert.Equal("patch", zones(NSurveillanceEventType.ZoneEnter));
 				Assert.Equal("patch", zones(NSurveillanceEventType.ZoneLeave));
-				Assert.Equal("down,up", zones(NSurveillanceEventType.ZoneCross));
-				Assert.Equal("up", zones(NSurveillanceEventType.ZoneCrossForward));
-				Assert.Equal("down", zones(NSurveillanceEventType.ZoneCrossBackward));
+				Assert.Equal("down,up,onto", zones(NSurveillanceEventType.ZoneCross));
+				Assert.Equal("down,onto", zones(NSurveillanceEventType.ZoneCrossForward));
+				Assert.Equal("up", zones(NSurveillanceEventType.ZoneCrossBackward));
 				Assert.True(Of(events, NSurveillanceEventType.ZoneEnter).Single().Frame < Of(events, NSurveillanceEventType.ZoneLeave).Single().Frame);
 
 				Assert.Single(Of(events, NSurveillanceEventType.MotionDetectionStarted));
@@ -192,8 +200,11 @@ namespace Surveillance.Tests
 		{
 			using (var surveillance = new NSurveillance())
 			{
-				NDeviceManager manager = surveillance.DeviceManager;
-				var camera = (NCamera)manager.ConnectToDevice(manager.Plugins[0], Data("crossing.gif"));
+				NCamera camera;
+				using (var form = new ConnectToDeviceForm())
+				{
+					camera = (NCamera)surveillance.DeviceManager.ConnectToDevice(form.SelectedPlugin, Data("crossing.gif"));
+				}
 				surveillance.Sources.Add(new NSurveillanceSource(NSurveillanceTrackingType.MotionDetection, camera));
 				List<Event> events = Run(surveillance, e =>
 				{

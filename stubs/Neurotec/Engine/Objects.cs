@@ -177,6 +177,7 @@ namespace Neurotec.Engine
 				if (state == value) return;
 				state = value;
 				OnPropertyChanged("State");
+				IsCapturingChanged.Invoke(this);
 			}
 		}
 

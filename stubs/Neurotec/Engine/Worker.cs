@@ -212,7 +212,9 @@ namespace Neurotec.Engine
 			}
 		}
 
-		/// <summary>Patch: enter and leave as the centre goes in or out. Tripwire: cross, forward (left to right of a segment) or backward.</summary>
+		/// <summary>Patch: enter and leave as the centre goes in or out. Tripwire: cross, forward (from the right of a
+		/// segment p(i)->p(i+1) to its left, the way 004's arrow points: left to right over a downward segment) or
+		/// backward. A centre on the line counts as on the right, so a step that lands on it crosses once.</summary>
 		private void Zones(SourceRun s, Track track, Point from, Point to, Func<DetailsObj> details)
 		{
 			ZoneObj[] zones;
@@ -232,9 +234,9 @@ namespace Neurotec.Engine
 					for (int i = 0; i + 1 < p.Length; i++)
 					{
 						long a = Side(p[i], p[i + 1], from), b = Side(p[i], p[i + 1], to);
-						if (a * b >= 0 || Side(from, to, p[i]) * Side(from, to, p[i + 1]) > 0) continue;
+						if ((a < 0) == (b < 0) || Side(from, to, p[i]) * Side(from, to, p[i + 1]) > 0) continue;
 						events.Add(EventType.ZoneCross);
-						events.Add(a < 0 ? EventType.ZoneCrossForward : EventType.ZoneCrossBackward);
+						events.Add(a >= 0 ? EventType.ZoneCrossForward : EventType.ZoneCrossBackward);
 					}
 				}
 				foreach (EventType type in events)
@@ -247,7 +249,7 @@ namespace Neurotec.Engine
 			}
 		}
 
-		/// <summary>Negative on the left of a->b as seen on the screen (y down), positive on its right.</summary>
+		/// <summary>Negative on the left of a->b for one walking from a to b on the screen (y down), positive on the right.</summary>
 		private static long Side(Point a, Point b, Point p)
 		{
 			return (long)(b.X - a.X) * (p.Y - a.Y) - (long)(b.Y - a.Y) * (p.X - a.X);
