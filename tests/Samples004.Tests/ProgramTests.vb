@@ -57,8 +57,27 @@ Public Class ProgramTests
 	Inherits InTempDirectory
 
 	<Fact>
-	Public Sub CancellingTheFirstConfigurationClosesTheProgram()
-		Using dialogs As New Dialogs(Sub(f) f.Close()), form As New MainForm()
+	Public Sub TheConfigurationNeedsAUsedSourceAndCancellingTheFirstClosesTheProgram()
+		Dim messages As List(Of String) = Nothing
+		Using dialogs As New Dialogs(Sub(f)
+										 If TypeOf f Is VideoForm Then
+											 UseVideo(f, "two-subjects.gif", NSurveillanceTrackingType.Faces)
+											 Return
+										 End If
+										 Click(f, "btnOk")
+										 Assert.Equal(1, messages.Count)
+										 Assert.True(f.Visible)
+										 Dim panel As SourcesPanel = Field(Of SourcesPanel)(f, "sourcesPanel")
+										 Field(Of ToolStripButton)(panel, "tsbAddVideo").PerformClick()
+										 Application.DoEvents()
+										 Dim grid As DataGridView = Field(Of DataGridView)(panel, "dataGridViewSources")
+										 grid.CurrentCell = grid.Rows(0).Cells(1)
+										 Field(Of ToolStripButton)(panel, "tsbRemove").PerformClick()
+										 Application.DoEvents()
+										 Assert.Equal(0, grid.Rows.Count)
+										 f.Close()
+									 End Sub), form As New MainForm()
+			messages = dialogs.Messages
 			form.Show()
 			WaitUntil(Function() form.IsDisposed)
 		End Using

@@ -95,13 +95,16 @@ Public Class RunTests
 	Public Sub SettingsAreSavedAndAppliedOrRefused()
 		Dim displayTime As Integer = SurveillanceConfig.MiscDisplayTime
 		Dim properties As String = SurveillanceConfig.SurveillanceProperties
+		Dim instances As String = SurveillanceConfig.Instances
 		Dim threshold As String = "70"
+		Dim newInstances As String = instances
 		Try
 			Using dialogs As New Dialogs(Sub(f)
 											 If TypeOf f Is SettingsForm Then
 												 Field(Of NumericUpDown)(f, "numDisplayTime").Value = 1500
 												 Dim grid As DataGridView = Field(Of DataGridView)(f, "dgvProperties")
 												 grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(0).Value) = "Matching.Threshold").Cells(1).Value = threshold
+												 Field(Of TextBox)(f, "txtInstances").Text = newInstances
 												 f.DialogResult = DialogResult.OK
 											 Else
 												 UseVideo(f, "two-subjects.gif", NSurveillanceTrackingType.Faces)
@@ -119,10 +122,17 @@ Public Class RunTests
 				Field(Of ToolStripMenuItem)(form, "settingsToolStripMenuItem").PerformClick()
 				Assert.StartsWith("Changing of settings failed", dialogs.Messages.Single())
 				Assert.Contains("Matching.Threshold=70", SurveillanceConfig.SurveillanceProperties)
+
+				threshold = "70"
+				newInstances = "127.0.0.1"
+				Field(Of ToolStripMenuItem)(form, "settingsToolStripMenuItem").PerformClick()
+				Assert.Equal("Changing of settings failed: Instance '127.0.0.1' is not host:port", dialogs.Messages.Last())
+				Assert.Equal(instances, SurveillanceConfig.Instances)
 			End Using
 		Finally
 			SurveillanceConfig.MiscDisplayTime = displayTime
 			SurveillanceConfig.SurveillanceProperties = properties
+			SurveillanceConfig.Instances = instances
 		End Try
 	End Sub
 

@@ -104,7 +104,10 @@ Public Class WatchListTests
 			For Each pair In {Tuple.Create(a, portA, portB), Tuple.Create(b, portB, portA)}
 				pair.Item1.Synchronization.ListenPort = pair.Item2
 				pair.Item1.Synchronization.UpdateInstances("127.0.0.1:" & pair.Item3)
-				pair.Item1.Synchronization.StartListener()
+				' A listener stopped at once, before its thread waits, ends that thread quietly.
+				For i As Integer = 0 To 20
+					pair.Item1.Synchronization.StartListener()
+				Next
 			Next
 			Try
 				SurveillanceConfig.Synchronize = True
@@ -112,7 +115,7 @@ Public Class WatchListTests
 				Using image As NImage = NImage.FromFile(Data("face.png")), template As NLTemplate = NLExtractor.Extract(image, attributes)
 					a.AddSubject(Guid.NewGuid(), "Anna", template.Save(), attributes, image)
 				End Using
-				WaitUntil(Function() b.FaceRecords.Count = 1)
+				WaitUntil(Function() b.Surveillance.GetTemplateIds().Length = 1)
 				Assert.Equal("Anna", b.FaceRecords(0).FaceId)
 				Assert.Equal(a.FaceRecords(0).Guid, b.FaceRecords(0).Guid)
 				Assert.Equal(New Rectangle(15, 15, 10, 10), b.FaceRecords(0).Attributes.BoundingRect)
@@ -120,8 +123,8 @@ Public Class WatchListTests
 				Assert.Equal(a.Surveillance.GetTemplateIds(), b.Surveillance.GetTemplateIds())
 
 				b.ClearSubjects()
-				WaitUntil(Function() a.FaceRecords.Count = 0)
-				Assert.Empty(a.Surveillance.GetTemplateIds())
+				WaitUntil(Function() a.Surveillance.GetTemplateIds().Length = 0)
+				Assert.Equal(0, a.FaceRecords.Count)
 			Finally
 				SurveillanceConfig.Synchronize = synchronize
 			End Try

@@ -31,16 +31,17 @@ Namespace Code
 		Public Property ListenPort As Integer
 
 		''' <summary>
-		''' Instances as "host:port", separated by ';', ',' or white space.
+		''' Instances as "host:port", separated by ';'.
 		''' </summary>
 		Public Sub UpdateInstances(ByVal instances As String)
 			Dim parsed As New List(Of KeyValuePair(Of String, Integer))()
-			For Each instance As String In If(instances, String.Empty).Split(New Char() {";"c, ","c, " "c, ControlChars.Cr, ControlChars.Lf, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
+			For Each instance As String In If(instances, String.Empty).Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
 				Dim colon As Integer = instance.LastIndexOf(":"c)
-				If colon <= 0 Then
+				Dim port As Integer
+				If colon <= 0 OrElse Not Integer.TryParse(instance.Substring(colon + 1), port) OrElse port < IPEndPoint.MinPort OrElse port > IPEndPoint.MaxPort Then
 					Throw New FormatException(String.Format("Instance '{0}' is not host:port", instance))
 				End If
-				parsed.Add(New KeyValuePair(Of String, Integer)(instance.Substring(0, colon), Integer.Parse(instance.Substring(colon + 1))))
+				parsed.Add(New KeyValuePair(Of String, Integer)(instance.Substring(0, colon).Trim(), port))
 			Next
 			_instances = parsed
 		End Sub
@@ -73,8 +74,9 @@ Namespace Code
 					End Using
 				Loop
 			Catch ex As SocketException
-				' The listener was stopped.
+				' The listener was stopped: while waiting, or (InvalidOperationException) before.
 			Catch ex As ObjectDisposedException
+			Catch ex As InvalidOperationException
 			End Try
 		End Sub
 

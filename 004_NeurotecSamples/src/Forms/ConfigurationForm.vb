@@ -49,6 +49,11 @@ Namespace Forms
 				If rbConfigFile.Checked AndAlso (txtConfigFile.Text.Length > 0 OrElse Not Config.WithConfigFile) Then
 					Config.LoadFromConfig(txtConfigFile.Text)
 				End If
+				' The program starts the engine on OK, and an engine without sources does not start.
+				If Config.GetSurveillance(rbConfigFile.Checked).Sources.Count = 0 Then
+					MessageBox.Show("Use at least one source.", "Configuration", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+					Return
+				End If
 				Config.WithConfigFile = rbConfigFile.Checked
 				DialogResult = DialogResult.OK
 			Catch ex As Exception

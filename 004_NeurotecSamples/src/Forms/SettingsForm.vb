@@ -32,10 +32,12 @@ Namespace Forms
 		End Sub
 
 		''' <summary>
-		''' The engine's properties are applied before they are kept, so a value the engine refuses
-		''' is reported and not saved.
+		''' The instances are read and the engine's properties applied before anything is kept, so
+		''' an instance list or a value that is refused is reported and not saved. The caller restarts
+		''' the synchronisation with what is saved.
 		''' </summary>
 		Public Sub SaveSettings()
+			Config.Synchronization.UpdateInstances(txtInstances.Text)
 			Dim properties As New Neurotec.NPropertyBag()
 			For Each row As DataGridViewRow In dgvProperties.Rows
 				properties(CStr(row.Cells(0).Value)) = CStr(row.Cells(1).Value)
@@ -49,7 +51,6 @@ Namespace Forms
 			SurveillanceConfig.Synchronize = chkSynchronize.Checked
 			SurveillanceConfig.ListenPort = CInt(numListenPort.Value)
 			SurveillanceConfig.Instances = txtInstances.Text
-			Config.ResetSettings()
 		End Sub
 	End Class
 End Namespace

@@ -225,10 +225,11 @@ Public Partial Class SourcesPanel
 	End Sub
 
 	Private Sub DataGridViewSourcesSelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles dataGridViewSources.SelectionChanged
-		' -1 when no row is selected. UpdateFormats then gets Nothing and does nothing.
+		' -1 when no row is selected. UpdateFormats then gets Nothing and does nothing. While the
+		' rows are cleared, a removed source's row may still be selected, past the end of AllSources.
 		Dim index As Integer = If(dataGridViewSources.SelectedRows.Count > 0, dataGridViewSources.SelectedRows(0).Index, -1)
 		If Config IsNot Nothing Then
-			_selectedSource = If(index <> -1, Config.AllSources(index), Nothing)
+			_selectedSource = If(index <> -1 AndAlso index < Config.AllSources.Count, Config.AllSources(index), Nothing)
 			UpdateFormats(index, _selectedSource)
 		Else
 			_selectedSource = Nothing
