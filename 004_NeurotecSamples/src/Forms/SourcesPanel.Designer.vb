@@ -115,7 +115,7 @@ Partial Class SourcesPanel
 		Me.dataGridViewSources.Name = "dataGridViewSources"
 		Me.dataGridViewSources.RowHeadersBorderStyle = System.Windows.Forms.DataGridViewHeaderBorderStyle.Single
 		Me.dataGridViewSources.RowHeadersVisible = False
-		dataGridViewCellStyle1.Padding = New System.Windows.Forms.Padding(5)
+		dataGridViewCellStyle1.Padding = New System.Windows.Forms.Padding(5, 0, 5, 0)
 		Me.dataGridViewSources.RowsDefaultCellStyle = dataGridViewCellStyle1
 		Me.dataGridViewSources.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.FullRowSelect
 		Me.dataGridViewSources.Size = New System.Drawing.Size(532, 313)
