@@ -97,6 +97,17 @@ Public Class ProgramTests
 			Assert.Equal(1, config.Surveillance.Sources.Count)
 			Assert.All(tree.Nodes, Sub(n) Assert.StartsWith("Source 1 - Subject", n.Text))
 			Assert.All(tree.Nodes, Sub(n) Assert.NotNull(n.Nodes("Track")))
+			' Down from a subject's last detail goes to the next subject, other keys leave the
+			' selection, and the widest row sets the scroll width.
+			Dim first As SimpleTreeNode = tree.Nodes(0)
+			first.IsExpanded = True
+			tree.Selected = first.Nodes.Last()
+			Invoke(tree, "ProcessCmdKey", New Message(), Keys.Delete)
+			Assert.Same(first.Nodes.Last(), tree.Selected)
+			Invoke(tree, "ProcessCmdKey", New Message(), Keys.Down)
+			Assert.Same(tree.Nodes(1), tree.Selected)
+			tree.Refresh()
+			Assert.Equal(tree.Nodes.Concat(first.Nodes).Max(Function(n) n.Bounds.Right), tree.AutoScrollMinSize.Width)
 			Assert.True(Field(Of ToolStripButton)(form, "tsbStart").Enabled)
 			Assert.Equal("&About", Field(Of ToolStripMenuItem)(form, "aboutToolStripMenuItem").Text)
 			Assert.Empty(dialogs.Messages)

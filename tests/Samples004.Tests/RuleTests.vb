@@ -104,5 +104,7 @@ Public Class RuleTests
 		Dim defaults As ZoneRecord = CType(serializer.Deserialize(New StringReader("<Zone Id=""hall""/>")), ZoneRecord)
 		Assert.Equal(NSurveillanceZoneType.Patch, defaults.Type)
 		Assert.Equal(ZoneAccess.AnyOne, defaults.Access)
+		Dim zones As ZoneRecord() = CType(New XmlSerializer(GetType(ZoneRecord())).Deserialize(New StringReader("<ArrayOfZoneRecord><ZoneRecord Id=""a""><Point X=""1"" Y=""2""/></ZoneRecord><ZoneRecord Id=""b""/></ArrayOfZoneRecord>")), ZoneRecord())
+		Assert.Equal({"a", "b"}, zones.Select(Function(z) z.Id))
 	End Sub
 End Class

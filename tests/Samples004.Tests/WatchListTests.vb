@@ -79,6 +79,16 @@ Public Class WatchListTests
 				Assert.Equal(40UI, image.Width)
 			End Using
 			Assert.Equal("face.png", config.FaceRecords.GetFaceIdByGuid([record].Guid))
+			' A configuration file loaded again while in use replaces its engine and keeps the
+			' watch list's templates.
+			Dim configFile As String = Path.Combine(TempDirectory, "config.xml")
+			File.WriteAllText(configFile, String.Format("<SurveillanceConfig><Cameras><Camera Video=""{0}"" TrackingType=""Faces""/></Cameras></SurveillanceConfig>", Data("two-subjects.gif")))
+			config.LoadFromConfig(configFile)
+			config.WithConfigFile = True
+			Dim loaded As NSurveillance = config.Surveillance
+			config.LoadFromConfig(configFile)
+			Assert.True(loaded.SafeHandle.IsClosed)
+			Assert.Equal({[record].Guid.ToString()}, config.Surveillance.GetTemplateIds())
 			Assert.Null(config.FaceRecords.GetFaceIdByGuid(Guid.NewGuid()))
 			Assert.False(config.FaceRecords.Remove(Guid.NewGuid()))
 			Assert.True(config.FaceRecords.Remove([record].Guid))

@@ -51,7 +51,7 @@ Namespace Code
 			_listener = New TcpListener(IPAddress.Any, ListenPort)
 			_listener.Start()
 			Dim thread As New Thread(AddressOf Listen) With {.IsBackground = True, .Name = "Watch list synchronization"}
-			thread.Start(_listener)
+			thread.Start(_listener.Server)
 		End Sub
 
 		Public Sub StopListener()
@@ -62,10 +62,11 @@ Namespace Code
 		End Sub
 
 		Private Sub Listen(ByVal state As Object)
-			Dim listener As TcpListener = CType(state, TcpListener)
+			' The listener's socket is held here, because Mono's Stop drops it from the listener.
+			Dim server As Socket = CType(state, Socket)
 			Try
 				Do
-					Using client As TcpClient = listener.AcceptTcpClient(), reader As New BinaryReader(client.GetStream())
+					Using client As Socket = server.Accept(), reader As New BinaryReader(New NetworkStream(client, True))
 						Try
 							Receive(reader)
 						Catch ex As EndOfStreamException
@@ -74,7 +75,7 @@ Namespace Code
 					End Using
 				Loop
 			Catch ex As SocketException
-				' The listener was stopped: while waiting, or (InvalidOperationException) before.
+				' The listener was stopped, while waiting or before.
 			Catch ex As ObjectDisposedException
 			Catch ex As InvalidOperationException
 			End Try

@@ -82,6 +82,10 @@ Namespace Code
                 LastDetailedAttributes.Dispose()
                 LastDetailedAttributes = Nothing
             End If
+            If BestAttributes IsNot Nothing Then
+                BestAttributes.Dispose()
+                BestAttributes = Nothing
+            End If
         End Sub
     End Class
 

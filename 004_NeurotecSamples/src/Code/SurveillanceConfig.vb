@@ -363,7 +363,11 @@ Public Class SurveillanceConfig
         End If
         ' The surveillance object is built from the file before the zones are read, because the
         ' zone loop walks its Sources.
-        SurveillanceFromConfig = New NSurveillance(path)
+        Dim newSurveillance As New NSurveillance(path)
+        If SurveillanceFromConfig IsNot Nothing Then
+            SurveillanceFromConfig.Dispose()
+        End If
+        SurveillanceFromConfig = newSurveillance
         ConfigFileName = path
         Zones.Clear()
         Dim doc As New XmlDocument()
@@ -397,6 +401,7 @@ Public Class SurveillanceConfig
         ' If the SurveillanceProperties node is missing, ConfigSurveillanceProperties becomes
         ' Nothing, and ResetSettings(True) parses that.
         ConfigSurveillanceProperties = If((surveillancePropertiesNode Is Nothing), Nothing, surveillancePropertiesNode.InnerText)
+        InitSurveillanceTemplates(SurveillanceFromConfig)
         ResetSettings(True)
     End Sub
 

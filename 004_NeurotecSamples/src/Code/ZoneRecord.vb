@@ -319,6 +319,9 @@ Namespace Code
 					Access = CType(System.Enum.Parse(GetType(ZoneAccess), value), ZoneAccess)
 				End If
 			Next i
+			' The whole element, children included, is passed, so the next one can be read.
+			reader.MoveToElement()
+			reader.Skip()
 		End Sub
 
 		Public Sub WriteXml(writer As System.Xml.XmlWriter) Implements IXmlSerializable.WriteXml

@@ -469,6 +469,7 @@ Partial Public Class MainForm
 				 "Add To Watch List")
 			End If
 		End If
+		form.Dispose()
 	End Sub
 
 	Private Sub ExitToolStripMenuItemClick(ByVal sender As Object, ByVal e As EventArgs) Handles exitToolStripMenuItem.Click
@@ -527,6 +528,7 @@ Partial Public Class MainForm
 			Dim paths As String() = openFileDialog.FileNames
 			Dim form As New EnrollForm() With {.Files = paths, .Config = _config}
 			form.ShowDialog()
+			form.Dispose()
 		End If
 	End Sub
 
@@ -535,6 +537,7 @@ Partial Public Class MainForm
 			Dim files As String() = GetAllImages(folderBrowserDialog.SelectedPath)
 			Dim form As New EnrollForm() With {.Files = files, .Config = _config}
 			form.ShowDialog()
+			form.Dispose()
 		End If
 	End Sub
 
@@ -681,11 +684,13 @@ Partial Public Class MainForm
 			' run while it is open. One of them calls NotifyReceived once every source has
 			' delivered a frame, and that ends this wait.
 			_framesWaitForm.ShowDialog()
+			_framesWaitForm.Dispose()
 			_framesWaitForm = Nothing
 			EnableControls()
 		Catch ioEx As IOException
 			If _framesWaitForm IsNot Nothing Then
 				_framesWaitForm.NotifyReceived()
+				_framesWaitForm.Dispose()
 				_framesWaitForm = Nothing
 			End If
 			MessageBox.Show(String.Format("Could not start surveillance: {0}", ioEx.Message))
@@ -781,8 +786,8 @@ Partial Public Class MainForm
 	''' <summary>
 	''' The first match wins, in this priority order. A current zone with NoOne access comes first.
 	''' Next is a forward crossing into a NoOne or AllowCrossBackwards zone. Then comes a backward
-	''' crossing into a NoOne or AllowCrossForward zone. If nothing matches, the string is set to
-	''' Nothing.
+	''' crossing into a NoOne or AllowCrossForward zone. Last is any crossing of a NoOne zone. If
+	''' nothing matches, the string is set to Nothing.
 	''' </summary>
 	Public Sub UpdateSubjectZoneViolationString(ByVal si As SubjectInfo)
 		For Each zoneId In si.CurrentZones
@@ -817,7 +822,7 @@ Partial Public Class MainForm
 			End If
 		Next zoneId
 
-		For Each zoneId In si.CurrentZones
+		For Each zoneId In si.CrossedZones
 			Dim zoneConfig = _config.Zones.Get(si.SourceIndex, zoneId.Id)
 
 			If zoneConfig.Access = ZoneAccess.NoOne Then
@@ -833,7 +838,7 @@ Partial Public Class MainForm
 		' Gray means the subject has no template and cannot be added.
 		node.ForeColor = If(si.Template IsNot Nothing, System.Drawing.Color.Black, System.Drawing.Color.DarkGray)
 
-		node.Font = New System.Drawing.Font(Font, System.Drawing.FontStyle.Bold)
+		If node.Font Is Nothing Then node.Font = New System.Drawing.Font(Font, System.Drawing.FontStyle.Bold)
 	End Sub
 
 	Private Sub UpdateNodeId(ByVal subjectNode As SimpleTreeNode, ByVal si As SubjectInfo)

@@ -147,19 +147,18 @@ Namespace Forms
 
 		Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
 			If Selected IsNot Nothing Then
-				' Right (39) is tested before Left (37) because 39 And 37 = 37, so a Right press
-				' would also match the Left mask. Arrow keys are consumed only while a node is
-				' selected; otherwise they go to the base handler.
-				If (keyData And Keys.Right) = Keys.Right Then
+				' The key code is compared without its modifiers. Arrow keys are consumed only while
+				' a node is selected; otherwise they go to the base handler.
+				If (keyData And Keys.KeyCode) = Keys.Right Then
 					OnRight()
 					Return True
-				ElseIf (keyData And Keys.Left) = Keys.Left Then
+				ElseIf (keyData And Keys.KeyCode) = Keys.Left Then
 					OnLeft()
 					Return True
-				ElseIf (keyData And Keys.Up) = Keys.Up Then
+				ElseIf (keyData And Keys.KeyCode) = Keys.Up Then
 					OnUp()
 					Return True
-				ElseIf (keyData And Keys.Down) = Keys.Down Then
+				ElseIf (keyData And Keys.KeyCode) = Keys.Down Then
 					OnDown()
 					Return True
 				End If
@@ -297,7 +296,7 @@ Namespace Forms
 				Return target
 			End If
 
-			Return GetNext(parent, If(parent.Parent IsNot Nothing, parent.Parent.Nodes, siblings), False)
+			Return GetNext(parent, If(parent.Parent IsNot Nothing, parent.Parent.Nodes, Nodes), False)
 		End Function
 
 		''' <summary>
@@ -345,8 +344,9 @@ Namespace Forms
 				level = item.level
 				nodeMeasurement = plusWidth
 
-				' An empty measurement means not yet measured, and the Text and Font setters clear
-				' it. Nodes without text keep the "Ag" size so they still take a row.
+				' An empty measurement means not yet measured, and the Text and Font setters and
+				' OnFontChanged clear it. Nodes without text keep the "Ag" size so they still take a
+				' row.
 				If node.textMeasurement.IsEmpty Then
 					If Not String.IsNullOrEmpty(node.Text) Then
 						nodeMeasurement = If(g Is Nothing, node.textMeasurement, g.MeasureString(node.Text, If(node.Font, Font)))
@@ -370,7 +370,7 @@ Namespace Forms
 				Else
 					node.PlusBounds = Rectangle.Empty
 				End If
-				minimum_size = New Size((padding_left + nodeWidth), (padding_top + nodeHeight))
+				minimum_size = New Size(Math.Max(minimum_size.Width, padding_left + nodeWidth), (padding_top + nodeHeight))
 			Next
 
 			Return minimum_size
@@ -406,6 +406,7 @@ Namespace Forms
 
 		Private Sub ResetNodeBounds(ByVal node As SimpleTreeNode)
 			node.Bounds = Rectangle.Empty
+			node.textMeasurement = SizeF.Empty
 			Dim n As SimpleTreeNode
 			For Each n In node.Nodes
 				ResetNodeBounds(n)

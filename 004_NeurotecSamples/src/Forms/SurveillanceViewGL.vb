@@ -533,10 +533,8 @@ Partial Public Class SurveillanceViewGL
 				GL.BindTexture(TextureTarget.Texture2D, data.Texture)
 				GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureMagFilter, CInt(TextureMinFilter.Linear))
 				GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureMinFilter, CInt(TextureMinFilter.Linear))
-				Using pixels As NBuffer = data.Image.GetPixels()
-					GL.TexImage2D(TextureTarget.Texture2D, 0, PixelInternalFormat.Rgb8, data.Width, data.Height, 0, OpenTK.Graphics.OpenGL.PixelFormat.Rgb, PixelType.UnsignedByte, pixels.Ptr)
-				End Using
-				data.UpdateTexture = False
+				' The block below converts the image and uploads it at its own size.
+				data.UpdateTexture = True
 			End If
 
 			If (data.Texture <> 0) AndAlso data.UpdateTexture Then
@@ -549,7 +547,7 @@ Partial Public Class SurveillanceViewGL
 				End If
 				GL.BindTexture(TextureTarget.Texture2D, data.Texture)
 				Using pixels As NBuffer = data.Image.GetPixels()
-					GL.TexSubImage2D(TextureTarget.Texture2D, 0, 0, 0, data.Width, data.Height, OpenTK.Graphics.OpenGL.PixelFormat.Rgb, PixelType.UnsignedByte, pixels.Ptr)
+					GL.TexImage2D(TextureTarget.Texture2D, 0, PixelInternalFormat.Rgb8, data.Width, data.Height, 0, OpenTK.Graphics.OpenGL.PixelFormat.Rgb, PixelType.UnsignedByte, pixels.Ptr)
 				End Using
 				data.UpdateTexture = False
 			End If
