@@ -14,8 +14,14 @@ Public Class RunTests
 
 	<Fact>
 	Public Sub ACameraRunsUntilStoppedFromTheToolbarOrTheMenu()
+		Dim reopened As Boolean = False
 		Using dialogs As New Dialogs(Sub(f)
-										 If TypeOf f Is ConnectToDeviceForm Then
+										 If reopened Then
+											 ' Choosing the configuration file leaves the camera used.
+											 Field(Of RadioButton)(f, "rbConfigFile").Checked = True
+											 f.Close()
+											 Assert.Equal(1, CType(f, ConfigurationForm).Config.GetSurveillance(False).Sources.Count)
+										 ElseIf TypeOf f Is ConnectToDeviceForm Then
 											 CType(f, ConnectToDeviceForm).Parameters = Data("crossing.gif")
 											 f.DialogResult = DialogResult.OK
 										 ElseIf TypeOf f Is ConfigurationForm Then
@@ -45,6 +51,8 @@ Public Class RunTests
 			WaitUntil(Function() IsRunning(form))
 			Field(Of ToolStripMenuItem)(form, "stopSurveillanceToolStripMenuItem").PerformClick()
 			WaitUntil(Function() Not IsRunning(form))
+			reopened = True
+			Field(Of ToolStripButton)(form, "tsbChangeConfiguration").PerformClick()
 			Assert.Empty(dialogs.Messages)
 		End Using
 	End Sub

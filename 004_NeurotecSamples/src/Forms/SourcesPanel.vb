@@ -64,8 +64,9 @@ Public Partial Class SourcesPanel
 
 	Protected Overrides Sub OnEnabledChanged(ByVal e As EventArgs)
 		' Pushes a pending cell edit into its source before the panel is disabled, while
-		' _selectedSource still points at the edited row; it is cleared below.
-		dataGridViewSources.CommitEdit(DataGridViewDataErrorContexts.Commit)
+		' _selectedSource still points at the edited row; it is cleared below. Mono would also
+		' commit a check box cell that is not being edited, as unchecked.
+		If dataGridViewSources.IsCurrentCellDirty Then dataGridViewSources.CommitEdit(DataGridViewDataErrorContexts.Commit)
 		Application.DoEvents()
 
 		MyBase.OnEnabledChanged(e)
