@@ -77,7 +77,6 @@ Namespace Code
 			Catch ex As SocketException
 				' The listener was stopped, while waiting or before.
 			Catch ex As ObjectDisposedException
-			Catch ex As InvalidOperationException
 			End Try
 		End Sub
 

@@ -526,18 +526,18 @@ Partial Public Class MainForm
 	Private Sub EnrollFromImagesToolStripMenuItemClick(ByVal sender As Object, ByVal e As EventArgs) Handles enrollFromImagesToolStripMenuItem.Click
 		If openFileDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
 			Dim paths As String() = openFileDialog.FileNames
-			Dim form As New EnrollForm() With {.Files = paths, .Config = _config}
-			form.ShowDialog()
-			form.Dispose()
+			Using form As New EnrollForm() With {.Files = paths, .Config = _config}
+				form.ShowDialog()
+			End Using
 		End If
 	End Sub
 
 	Private Sub EnrollFromDirectoryToolStripMenuItemClick(ByVal sender As Object, ByVal e As EventArgs) Handles enrollFromDirectoryToolStripMenuItem.Click
 		If folderBrowserDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
 			Dim files As String() = GetAllImages(folderBrowserDialog.SelectedPath)
-			Dim form As New EnrollForm() With {.Files = files, .Config = _config}
-			form.ShowDialog()
-			form.Dispose()
+			Using form As New EnrollForm() With {.Files = files, .Config = _config}
+				form.ShowDialog()
+			End Using
 		End If
 	End Sub
 
