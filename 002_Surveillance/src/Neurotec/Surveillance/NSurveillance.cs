@@ -116,7 +116,7 @@ namespace Neurotec.Surveillance
 		private static extern int NSurveillanceRemoveAllTemplates(HNObject hSurveillance);
 
 		[DllImport(NSurveillance.DllName)]
-		private static extern int NSurveillanceGetTemplateIdsN(HNObject hSurveillance, IntPtr arhTemplateIds, int tempalteIdsLength);
+		private static extern int NSurveillanceGetTemplateIdsN(HNObject hSurveillance, IntPtr arhTemplateIds, int templateIdsLength);
 		#endregion
 
 		public const string DllName = "NSurveillance";
@@ -267,9 +267,9 @@ namespace Neurotec.Surveillance
 
 		public void RemoveTemplate(string templateId)
 		{
-			using (var tempId = new NStringWrapper(templateId))
+			using (var templateIdWrapper = new NStringWrapper(templateId))
 			{
-				NResult.Check(NSurveillanceRemoveTemplateN(SafeHandle, tempId.Handle));
+				NResult.Check(NSurveillanceRemoveTemplateN(SafeHandle, templateIdWrapper.Handle));
 			}
 		}
 

@@ -196,10 +196,7 @@ namespace Neurotec.Surveillance
         {
             get
             {
-                // Initialising the struct is not needed for an out argument; the native call
-                // overwrites it, and NResult.Check throws before a partly filled value is
-                // returned.
-                Neurotec.Drawing.Rectangle value = new Neurotec.Drawing.Rectangle();
+                Neurotec.Drawing.Rectangle value;
                 NResult.Check(NsedGetRectangle(SafeHandle, out value));
                 return value;
             }

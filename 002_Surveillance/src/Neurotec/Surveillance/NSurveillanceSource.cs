@@ -22,7 +22,7 @@ namespace Neurotec.Surveillance
         [System.Runtime.InteropServices.DllImport("NSurveillance")]
         private static extern int NSurveillanceSourceTypeOf(out Neurotec.Interop.HNObject hValue);
         [System.Runtime.InteropServices.DllImport("NSurveillance")]
-        private static extern int NSurveillanceSourceCreate(out Neurotec.Interop.HNObject phZone);
+        private static extern int NSurveillanceSourceCreate(out Neurotec.Interop.HNObject phSource);
         [System.Runtime.InteropServices.DllImport("NSurveillance")]
         private static extern int NSurveillanceSourceCreateFromCamera(Neurotec.Interop.HNObject hCamera, NSurveillanceTrackingType processingType, out Neurotec.Interop.HNObject phSource);
         [System.Runtime.InteropServices.DllImport("NSurveillance")]

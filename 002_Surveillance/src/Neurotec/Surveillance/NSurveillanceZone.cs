@@ -107,10 +107,10 @@ namespace Neurotec.Surveillance
 		{
 			get
 			{
-				NSurveillanceZoneType h;
+				NSurveillanceZoneType value;
 				// Each get is a native call, so repeated reads reflect changes made by the engine.
-				NResult.Check(NSurveillanceZoneGetType(SafeHandle, out h));
-				return h;
+				NResult.Check(NSurveillanceZoneGetType(SafeHandle, out value));
+				return value;
 			}
 			set
 			{

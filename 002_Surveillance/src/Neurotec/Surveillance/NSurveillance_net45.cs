@@ -272,7 +272,7 @@ namespace Neurotec.Surveillance
 			}
 		}
 		[DllImport("NSurveillance")]
-		private static extern int NCameraCalibrationCalibrate(int width, int height, IntPtr arHeights, int heighsCount, IntPtr arLengths, int lengthsCount, [In] ref NCalibrationParams param, out HNObject hValue);
+		private static extern int NCameraCalibrationCalibrate(int width, int height, IntPtr arHeights, int heightsCount, IntPtr arLengths, int lengthsCount, [In] ref NCalibrationParams param, out HNObject hValue);
 		[DllImport("NSurveillance")]
 		private static extern int NCameraCalibrationSetWidth(HNObject hCalibration, int value);
 		[DllImport("NSurveillance")]
