@@ -47,7 +47,7 @@ Public Class SurveillanceEventData
 				End Select
 			End If
 			' Anything needed from info must be read before this point.
-			DirectCast(info, IDisposable).Dispose()
+			info.Dispose()
 		Next info
 	End Sub
 

@@ -42,7 +42,7 @@ Public Class SurveillanceView
 			End If
 
 			If value IsNot Nothing Then
-				DataChanged(Fix(value.Width), Fix(value.Height))
+				DataChanged(value.Width, value.Height)
 			Else
 				' With no image the view shrinks to 1x1, forgets subjects and stops zone drawing.
 				DataChanged(1, 1)
@@ -137,7 +137,7 @@ Public Class SurveillanceView
 		Using pen As Pen = New Pen(FaceRectangleColor, FaceRectangleWidth)
 			For Each s As Subject In _subjects.Values
 				' Age is measured against the frame timestamp, not the clock.
-				Dim timespan As TimeSpan = CType((_frameTimeStamp - s.LastUpdate), TimeSpan)
+				Dim timespan As TimeSpan = _frameTimeStamp - s.LastUpdate
 				If timespan.TotalSeconds < 1 Then
 					g.DrawRectangle(pen, s.Rectangle)
 				End If
@@ -146,8 +146,8 @@ Public Class SurveillanceView
 
 		' Dividing by Zoom keeps markers about 4 screen pixels after the transform. At Zoom 2 that
 		' is 2 image units.
-		Dim ps As New SizeF(CSng(4 / Zoom), CSng(4 / Zoom))
-		Dim pw As Single = CSng(2 / Zoom)
+		Dim ps As New SizeF(4 / Zoom, 4 / Zoom)
+		Dim pw As Single = 2 / Zoom
 
 		If ZonePoints.Count > 0 Then
 			Using pen As Pen = New Pen(Color.GreenYellow, pw)
@@ -159,11 +159,11 @@ Public Class SurveillanceView
 					If i > 0 Then
 						' Centres the line on the marker. Fix truncates, so at Zoom 4 the offset
 						' is 0.
-						Dim px As Integer = ZonePoints(i - 1).X + CInt(Math.Truncate(CSng(Fix(ps.Width / 2f))))
-						Dim py As Integer = ZonePoints(i - 1).Y + CInt(Math.Truncate(CSng(Fix(ps.Height / 2f))))
+						Dim px As Integer = ZonePoints(i - 1).X + CInt(Fix(ps.Width / 2.0F))
+						Dim py As Integer = ZonePoints(i - 1).Y + CInt(Fix(ps.Height / 2.0F))
 
-						Dim sx As Integer = p.X + CInt(Math.Truncate(CSng(Fix(ps.Width / 2f))))
-						Dim sy As Integer = p.Y + CInt(Math.Truncate(CSng(Fix(ps.Height / 2f))))
+						Dim sx As Integer = p.X + CInt(Fix(ps.Width / 2.0F))
+						Dim sy As Integer = p.Y + CInt(Fix(ps.Height / 2.0F))
 
 						g.DrawLine(pen, px, py, sx, sy)
 					End If
@@ -186,19 +186,19 @@ Public Class SurveillanceView
 		If DrawZones Then
 			Using pen As Pen = New Pen(Color.GreenYellow, pw)
 				pen.DashPattern = New Single() {5, 5}
-				g.FillEllipse(Brushes.LightGreen, CSng(_mouse.X), CSng(_mouse.Y), ps.Width,
+				g.FillEllipse(Brushes.LightGreen, _mouse.X, _mouse.Y, ps.Width,
 					ps.Height)
 				If _mp1 <> -1 AndAlso _mp1 < ZonePoints.Count Then
 					Dim fp As Point = If((ZoneType = NSurveillanceZoneType.Tripwire), ZonePoints(ZonePoints.Count - 1), ZonePoints(_mp1))
-					Dim mx As Integer = _mouse.X + CInt(Math.Truncate(CSng(Fix(ps.Width / 2f))))
-					Dim my As Integer = _mouse.Y + CInt(Math.Truncate(CSng(Fix(ps.Height / 2f))))
-					Dim px As Integer = fp.X + CInt(Math.Truncate(CSng(Fix(ps.Width / 2f))))
-					Dim py As Integer = fp.Y + CInt(Math.Truncate(CSng(Fix(ps.Height / 2f))))
+					Dim mx As Integer = _mouse.X + CInt(Fix(ps.Width / 2.0F))
+					Dim my As Integer = _mouse.Y + CInt(Fix(ps.Height / 2.0F))
+					Dim px As Integer = fp.X + CInt(Fix(ps.Width / 2.0F))
+					Dim py As Integer = fp.Y + CInt(Fix(ps.Height / 2.0F))
 					g.DrawLine(pen, px, py, mx, my)
 					If _mp2 <> -1 AndAlso _mp2 < ZonePoints.Count AndAlso ZoneType = NSurveillanceZoneType.Patch Then
-						px = ZonePoints(_mp2).X + CInt(Math.Truncate(CSng(Fix(ps.Width / 2f))))
+						px = ZonePoints(_mp2).X + CInt(Fix(ps.Width / 2.0F))
 
-						py = ZonePoints(_mp2).Y + CInt(Math.Truncate(CSng(Fix(ps.Height / 2f))))
+						py = ZonePoints(_mp2).Y + CInt(Fix(ps.Height / 2.0F))
 
 						g.DrawLine(pen, px, py, mx, my)
 					End If
@@ -241,8 +241,8 @@ Public Class SurveillanceView
 		Dim x As Integer = CInt(Fix((2 * ix - Width) / (2.0F * Zoom)))
 		Dim y As Integer = CInt(Fix((2 * iy - Height) / (2.0F * Zoom)))
 		If _image IsNot Nothing Then
-			x += CInt(Fix(_image.Width)) / 2
-			y += CInt(Fix(_image.Height)) / 2
+			x += CInt(_image.Width) / 2
+			y += CInt(_image.Height) / 2
 		End If
 		ox = x
 		oy = y
@@ -326,8 +326,8 @@ Public Class SurveillanceView
 			Dim x As Integer = CInt(Fix(ZonePoints(i).X * _zoom / Zoom))
 			Dim y As Integer = CInt(Fix(ZonePoints(i).Y * _zoom / Zoom))
 			If _firstFrame Then
-				x += CInt(Fix(Image.Width)) / 2
-				y += CInt(Fix(Image.Height)) / 2
+				x += CInt(Image.Width) / 2
+				y += CInt(Image.Height) / 2
 			End If
 			list.Add(New Point(x, y))
 		Next i
