@@ -108,16 +108,15 @@ Public Class EventData
         End Set
     End Property
     Private m_Image As NImage
-    Private m_Bitmap As Bitmap
     Public Property BoundingRectangle() As Rectangle
         Get
-            Return m_Rectangle
+            Return m_BoundingRectangle
         End Get
         Set(value As Rectangle)
-            m_Rectangle = value
+            m_BoundingRectangle = value
         End Set
     End Property
-    Private m_Rectangle As Rectangle
+    Private m_BoundingRectangle As Rectangle
     Public Property Attributes As NLAttributes
         Get
             Return m_Attributes
@@ -209,7 +208,7 @@ Public Class EventData
         ' Both values start as NaN and stay NaN unless motion-detection details arrive, which lets
         ' readers tell "no data" from zero.
         ObjectSpeed = Double.NaN
-        ObjectArea = ObjectSpeed
+        ObjectArea = Double.NaN
         ' When an error is present, only the common fields are filled, and both subject methods
         ' rethrow that error.
         If Me.EventError Is Nothing Then
@@ -249,15 +248,15 @@ Public Class EventData
                     Else
                         ' Motion data applies only to subjects that are not faces. If the details
                         ' are Nothing, area and speed stay NaN.
-                        Dim details_ As NsedMotionDetectionDetails = details.MotionDectionDetails
-                        If details_ IsNot Nothing Then
-                            Me.RecomendedObjectClass = details_.RecomendedObjectClass
+                        Dim motionDetails As NsedMotionDetectionDetails = details.MotionDectionDetails
+                        If motionDetails IsNot Nothing Then
+                            Me.RecomendedObjectClass = motionDetails.RecomendedObjectClass
                             ' The recommended class's score is looked up by its name in the same
                             ' Scores collection.
-                            Me.RecomendedObjectClassScore = details_.Scores(Me.RecomendedObjectClass)
-                            Me.Scores = details_.Scores.ToArray()
-                            Me.ObjectArea = details_.Area
-                            Me.ObjectSpeed = details_.Speed
+                            Me.RecomendedObjectClassScore = motionDetails.Scores(Me.RecomendedObjectClass)
+                            Me.Scores = motionDetails.Scores.ToArray()
+                            Me.ObjectArea = motionDetails.Area
+                            Me.ObjectSpeed = motionDetails.Speed
                         End If
                     End If
                 ' This is the last event for a trace. It brings no image, and face subjects bring
@@ -281,10 +280,10 @@ Public Class EventData
     ''' </summary>
     Public ReadOnly Property UniqueId() As Long
         Get
-            Dim low As Integer = SourceIndex << 16 Or StartCount
-            Dim high As Integer = Me.TraceIndex
+            Dim high As Integer = SourceIndex << 16 Or StartCount
+            Dim low As Integer = Me.TraceIndex
             ' CUInt keeps TraceIndex from sign-extending into the upper half.
-            Return (CLng(Fix(low)) << 32) Or Fix(CLng(CUInt(high)))
+            Return (CLng(high) << 32) Or CLng(CUInt(low))
         End Get
     End Property
     Public Property ObjectArea As Double

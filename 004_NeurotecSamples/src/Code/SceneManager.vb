@@ -27,7 +27,7 @@ Namespace Code
             ' Clear runs before View is replaced so the old view has its images and scenes reset.
             Clear()
 
-            Dim myZones As Surveillance.NSurveillanceZone
+            Dim zone As Surveillance.NSurveillanceZone
             Dim sources As Surveillance.NSurveillance.SourceCollection = config.Surveillance.Sources
             Dim zoneDict As ZoneDictionary = config.Zones
 
@@ -42,8 +42,8 @@ Namespace Code
                 info.FpsMeasureTime = SceneManager.FpsMeasureTime
 
                 With info
-                    For Each myZones In sources.Item(i).Zones
-                        .Zones.Add(zoneDict.Get(i, myZones.Id))
+                    For Each zone In sources.Item(i).Zones
+                        .Zones.Add(zoneDict.Get(i, zone.Id))
                     Next
                 End With
 

@@ -418,12 +418,12 @@ Public Class SurveillanceConfig
         ResetSettings(WithConfigFile)
     End Sub
 
-    Public Sub AddSubject(ByVal guid As Guid, ByVal subejctId As String, ByVal features As NBuffer, ByVal bestAttributes As NLAttributes, ByVal bestImage As Images.NImage)
+    Public Sub AddSubject(ByVal guid As Guid, ByVal subjectId As String, ByVal features As NBuffer, ByVal bestAttributes As NLAttributes, ByVal bestImage As Images.NImage)
         SyncLock _syncLock
             ' The template key is the Guid string, matching the key used by
             ' InitSurveillanceTemplates and template removal.
             Me.Surveillance.AddTemplate(guid.ToString(), features)
-            Dim [record] As New FaceRecord(-1, features.ToArray(), subejctId, DateTime.Now, bestAttributes, guid)
+            Dim [record] As New FaceRecord(-1, features.ToArray(), subjectId, DateTime.Now, bestAttributes, guid)
             FaceRecords.Add([record], bestImage)
             If Synchronize Then
                 Synchronization.InsertRecord([record], bestImage)

@@ -60,10 +60,8 @@ Namespace Code
 
 		Private Shared Function GetLineAngle(p1 As System.Drawing.Point, p2 As System.Drawing.Point) As System.Double
 #Disable Warning BC42016 ' Conversion from 'Integer' to 'Single' may lose precision. 
-#Disable Warning BC42016 ' Conversion from 'Integer' to 'Single' may lose precision. 
 			Dim deltaX As System.Single = p2.X - p1.X
 			Dim deltaY As System.Single = p2.Y - p1.Y
-#Enable Warning BC42016 ' Conversion from 'Integer' to 'Single' may lose precision. 
 #Enable Warning BC42016 ' Conversion from 'Integer' to 'Single' may lose precision. 
 
 			' Atan2 returns (-π, π]. Adding 2π maps it to [0, 2π).
@@ -93,9 +91,7 @@ Namespace Code
 				max.X = Math.Max(max.X, point.X)
 				max.Y = Math.Max(max.Y, point.Y)
 			Next point
-			Dim result As System.Drawing.Rectangle = New System.Drawing.Rectangle(min.X, min.Y, max.X - min.X, max.Y - min.Y)
-
-			Return result
+			Return New System.Drawing.Rectangle(min.X, min.Y, max.X - min.X, max.Y - min.Y)
 		End Function
 
 #End Region
@@ -163,10 +159,9 @@ Namespace Code
 #Region "Paint"
 
 		Public Sub PaintZoneGL()
-			Dim maxAlpha As System.Byte = FillZoneMaxAlpha
 			' The fill alpha is capped by FillZoneMaxAlpha. That value stays 0 unless it is
 			' loaded, so the cap is then 0.
-			Dim alpha As System.Byte = System.Math.Min(maxAlpha, Color.A)
+			Dim alpha As System.Byte = System.Math.Min(FillZoneMaxAlpha, Color.A)
 
 			If Points.Length <= 1 Then
 				Return
@@ -189,7 +184,7 @@ Namespace Code
 
 
 						' One arrow per segment, so n points give n-1 arrows.
-						For i As Integer = 0 To Points.Length - 1 - 1
+						For i As Integer = 0 To Points.Length - 2
 
 #Disable Warning BC42016 ' Conversion from 'Integer' to 'Single' may lose precision. 
 
@@ -252,7 +247,7 @@ Namespace Code
 					If Access = ZoneAccess.AllowCrossBackwards OrElse Access = ZoneAccess.AllowCrossForward Then
 						Dim forward As Boolean = (Access = ZoneAccess.AllowCrossForward)
 
-						For i As Integer = 0 To Points.Length - 1 - 1
+						For i As Integer = 0 To Points.Length - 2
 
 							Dim p1 As Point = If(forward, Points(i), Points(i + 1))
 							Dim p2 As Point = If(forward, Points(i + 1), Points(i))
