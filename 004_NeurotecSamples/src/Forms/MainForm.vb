@@ -174,8 +174,7 @@ Partial Public Class MainForm
 				Dim nodeText As String = String.Format("appeared at {0}", data.TimeStamp.ToLocalTime())
 				' The named children from GetSubjectAppearedNodes are what the Nodes("FrameIndex")
 				' and Nodes("Rectangle") lookups below rely on.
-				Dim rootNode As New SimpleTreeNode(nodeText, GetSubjectAppearedNodes().ToArray()) With {.Name = "Appeared"}
-				Dim appearedDetailsNode As SimpleTreeNode = rootNode
+				Dim appearedDetailsNode As New SimpleTreeNode(nodeText, GetSubjectAppearedNodes().ToArray()) With {.Name = "Appeared"}
 				appearedDetailsNode.Nodes("FrameIndex").Text = _
 					 String.Format("FrameIndex: {0}", si.FrameIndex)
 				appearedDetailsNode.Nodes("Rectangle").Text = _
@@ -219,7 +218,6 @@ Partial Public Class MainForm
 	Private Sub OnSubjectTrack(ByVal dataArray As EventData())
 		For Each evntData As EventData In dataArray
 			Try
-				Dim sourceIndex As Integer = evntData.SourceIndex
 				If evntData.EventError IsNot Nothing Then
 					MessageBox.Show(String.Format("Error occured while tracking subject from source #{0}: {1}", evntData.SourceIndex, _
 					 evntData.EventError), "Tracking error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -284,8 +282,6 @@ Partial Public Class MainForm
 					Continue For
 				End If
 
-				Dim sourceIndex As Integer = evntData.SourceIndex
-
 				Dim node = treeView.Nodes.FirstOrDefault(Function(n) n.Tag Is subject)
 
 				If node Is Nothing Then
@@ -330,7 +326,6 @@ Partial Public Class MainForm
 	Private Sub OnZoneEvent(ByVal dataArray As EventData())
 		For Each evntData As EventData In dataArray
 			Try
-				Dim sourceIndex As Integer = evntData.SourceIndex
 				If evntData.EventError IsNot Nothing Then
 					MessageBox.Show(String.Format("Error occured while tracking subject from source #{0}: {1}", evntData.SourceIndex, _
 					 evntData.EventError), "Tracking error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -392,7 +387,7 @@ Partial Public Class MainForm
 
 		' The unused view gets zero width: with OpenGL, column 1 (view) is hidden; otherwise
 		' column 0 (viewGL) is.
-		viewsTableLayoutPanel.ColumnStyles(CInt(IIf(_useOpenGL, 1, 0))).Width = 0
+		viewsTableLayoutPanel.ColumnStyles(If(_useOpenGL, 1, 0)).Width = 0
 	End Sub
 
 	Private Sub MainFormShown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
@@ -772,15 +767,15 @@ Partial Public Class MainForm
 	''' "png", and file names are tested with a case-sensitive EndsWith.
 	''' </summary>
 	Private Shared Function GetAllImages(ByVal path As String) As String()
-		Dim xx As New List(Of String)()
+		Dim imageFiles As New List(Of String)()
 		Dim filter = NImages.GetOpenFileFilter()
 		Dim supportedFormats = filter.Split(";"c)
 		Dim files = Directory.GetFiles(path, "*", SearchOption.AllDirectories)
 		For i As Integer = 0 To supportedFormats.Length - 1
 			Dim format = supportedFormats(i).Replace("*.", String.Empty)
-			xx.AddRange(Array.FindAll(files, Function(x) x.EndsWith(format)))
+			imageFiles.AddRange(Array.FindAll(files, Function(x) x.EndsWith(format)))
 		Next i
-		Return xx.ToArray()
+		Return imageFiles.ToArray()
 	End Function
 
 	''' <summary>
@@ -790,17 +785,17 @@ Partial Public Class MainForm
 	''' nothing matches, the string is set to Nothing.
 	''' </summary>
 	Public Sub UpdateSubjectZoneViolationString(ByVal si As SubjectInfo)
-		For Each zoneId In si.CurrentZones
-			Dim zoneConfig = _config.Zones.Get(si.SourceIndex, zoneId.Id)
+		For Each zone In si.CurrentZones
+			Dim zoneConfig = _config.Zones.Get(si.SourceIndex, zone.Id)
 
 			If zoneConfig.Access = ZoneAccess.NoOne Then
 				si.ZoneViolationString = String.Format("Access denied: {0}", zoneConfig.Id)
 				Return
 			End If
-		Next zoneId
+		Next zone
 
-		For Each zoneId In si.CrossedForwardZones
-			Dim zoneConfig = _config.Zones.Get(si.SourceIndex, zoneId.Id)
+		For Each zone In si.CrossedForwardZones
+			Dim zoneConfig = _config.Zones.Get(si.SourceIndex, zone.Id)
 
 			If zoneConfig.Access = ZoneAccess.NoOne Then
 				si.ZoneViolationString = String.Format("Crossed zone: {0}", zoneConfig.Id)
@@ -809,9 +804,9 @@ Partial Public Class MainForm
 				si.ZoneViolationString = String.Format("Wrong direction: {0}", zoneConfig.Id)
 				Return
 			End If
-		Next zoneId
-		For Each zoneId In si.CrossedBackwardZones
-			Dim zoneConfig = _config.Zones.Get(si.SourceIndex, zoneId.Id)
+		Next zone
+		For Each zone In si.CrossedBackwardZones
+			Dim zoneConfig = _config.Zones.Get(si.SourceIndex, zone.Id)
 
 			If zoneConfig.Access = ZoneAccess.NoOne Then
 				si.ZoneViolationString = String.Format("Crossed zone: {0}", zoneConfig.Id)
@@ -820,16 +815,16 @@ Partial Public Class MainForm
 				si.ZoneViolationString = String.Format("Wrong direction: {0}", zoneConfig.Id)
 				Return
 			End If
-		Next zoneId
+		Next zone
 
-		For Each zoneId In si.CrossedZones
-			Dim zoneConfig = _config.Zones.Get(si.SourceIndex, zoneId.Id)
+		For Each zone In si.CrossedZones
+			Dim zoneConfig = _config.Zones.Get(si.SourceIndex, zone.Id)
 
 			If zoneConfig.Access = ZoneAccess.NoOne Then
 				si.ZoneViolationString = String.Format("Crossed zone: {0}", zoneConfig.Id)
 				Return
 			End If
-		Next zoneId
+		Next zone
 
 		si.ZoneViolationString = Nothing
 	End Sub
@@ -857,11 +852,9 @@ Partial Public Class MainForm
 	End Sub
 
 	Private Function CreateBestMatchesNode(ByVal matches As NsedMatchResult()) As SimpleTreeNode
-		Dim node As SimpleTreeNode
 		' The header shows the configured maximum result count, not how many matches were
 		' returned.
-		Dim head As New SimpleTreeNode(String.Format("Top {0} of Best Matches", _config.Surveillance.MatchingMaximalResultCount)) With {.Name = "BestMatches"}
-		node = head
+		Dim node As New SimpleTreeNode(String.Format("Top {0} of Best Matches", _config.Surveillance.MatchingMaximalResultCount)) With {.Name = "BestMatches"}
 
 		If matches IsNot Nothing AndAlso matches.Length <> 0 Then
 			For Each match In matches
@@ -1056,57 +1049,57 @@ Partial Public Class MainForm
 	''' returned.
 	''' </summary>
 	Private Function GetEmotionString(ByVal attributes As NLAttributes) As String
-		Dim str As String = String.Empty
+		Dim emotion As String = String.Empty
 		Dim confidence As Byte = 0
-		Dim iconfidence As Byte
+		Dim emotionConfidence As Byte
 
-		iconfidence = attributes.EmotionAngerConfidence
-		If iconfidence <= 100 AndAlso iconfidence > confidence Then
-			confidence = iconfidence
-			str = "Anger"
+		emotionConfidence = attributes.EmotionAngerConfidence
+		If emotionConfidence <= 100 AndAlso emotionConfidence > confidence Then
+			confidence = emotionConfidence
+			emotion = "Anger"
 		End If
 
-		iconfidence = attributes.EmotionNeutralConfidence
-		If iconfidence <= 100 AndAlso iconfidence > confidence Then
-			confidence = iconfidence
-			str = "Neutral"
+		emotionConfidence = attributes.EmotionNeutralConfidence
+		If emotionConfidence <= 100 AndAlso emotionConfidence > confidence Then
+			confidence = emotionConfidence
+			emotion = "Neutral"
 		End If
 
-		iconfidence = attributes.EmotionDisgustConfidence
-		If iconfidence <= 100 AndAlso iconfidence > confidence Then
-			confidence = iconfidence
-			str = "Disgust"
+		emotionConfidence = attributes.EmotionDisgustConfidence
+		If emotionConfidence <= 100 AndAlso emotionConfidence > confidence Then
+			confidence = emotionConfidence
+			emotion = "Disgust"
 		End If
 
-		iconfidence = attributes.EmotionFearConfidence
-		If iconfidence <= 100 AndAlso iconfidence > confidence Then
-			confidence = iconfidence
-			str = "Fear"
+		emotionConfidence = attributes.EmotionFearConfidence
+		If emotionConfidence <= 100 AndAlso emotionConfidence > confidence Then
+			confidence = emotionConfidence
+			emotion = "Fear"
 		End If
 
-		iconfidence = attributes.EmotionHappinessConfidence
-		If iconfidence <= 100 AndAlso iconfidence > confidence Then
-			confidence = iconfidence
-			str = "Happiness"
+		emotionConfidence = attributes.EmotionHappinessConfidence
+		If emotionConfidence <= 100 AndAlso emotionConfidence > confidence Then
+			confidence = emotionConfidence
+			emotion = "Happiness"
 		End If
 
-		iconfidence = attributes.EmotionSadnessConfidence
-		If iconfidence <= 100 AndAlso iconfidence > confidence Then
-			confidence = iconfidence
-			str = "Sadness"
+		emotionConfidence = attributes.EmotionSadnessConfidence
+		If emotionConfidence <= 100 AndAlso emotionConfidence > confidence Then
+			confidence = emotionConfidence
+			emotion = "Sadness"
 		End If
 
-		iconfidence = attributes.EmotionSurpriseConfidence
-		If iconfidence <= 100 AndAlso iconfidence > confidence Then
-			confidence = iconfidence
-			str = "Surprise"
+		emotionConfidence = attributes.EmotionSurpriseConfidence
+		If emotionConfidence <= 100 AndAlso emotionConfidence > confidence Then
+			confidence = emotionConfidence
+			emotion = "Surprise"
 		End If
 
 		If confidence = 0 Then
 			Return "Emotion: Not detecting"
 		End If
 
-		Return String.Format("Emotion: {0}, Confidence: {1}", str, confidence)
+		Return String.Format("Emotion: {0}, Confidence: {1}", emotion, confidence)
 	End Function
 
 	Private Sub FillSubjectTrackNodeFaces(ByVal node As SimpleTreeNode, ByVal si As SubjectInfo)
@@ -1122,11 +1115,11 @@ Partial Public Class MainForm
 		Dim detailsNode As SimpleTreeNode = node.Nodes("Details")
 
 		If attributes IsNot Nothing Then
-			Dim po As NLFeaturePoint = attributes.LeftEyeCenter
-			Dim pr As NLFeaturePoint = attributes.RightEyeCenter
+			Dim leftEye As NLFeaturePoint = attributes.LeftEyeCenter
+			Dim rightEye As NLFeaturePoint = attributes.RightEyeCenter
 
-			Dim po1 As String = String.Format("{0}; {1}", po.X, po.Y)
-			Dim pr1 As String = String.Format("{0}; {1}", pr.X, pr.Y)
+			Dim leftEyeText As String = String.Format("{0}; {1}", leftEye.X, leftEye.Y)
+			Dim rightEyeText As String = String.Format("{0}; {1}", rightEye.X, rightEye.Y)
 
 			' Detail children are built once, on the first detailed attributes, using the
 			' _features in effect at that moment.
@@ -1141,7 +1134,7 @@ Partial Public Class MainForm
 			detailsNode.Nodes("FrameIndex").Text = String.Format("FrameIndex: {0}", si.LastDetailedAttributesFrameIndex)
 
 			detailsNode.Nodes("Status").Text = String.Format("Status: {0}", attributes.Status)
-			detailsNode.Nodes("Eyes").Text = String.Format("Eyes at: ({0}) and ({1})", po1, pr1)
+			detailsNode.Nodes("Eyes").Text = String.Format("Eyes at: ({0}) and ({1})", leftEyeText, rightEyeText)
 
 			rect = attributes.BoundingRect
 			detailsNode.Nodes("Rectangle").Text = _
@@ -1198,16 +1191,16 @@ Partial Public Class MainForm
 			node.Nodes("Class").Text = String.Format("ObjectClass: {0}, score = {1}", si.RecomendedObjectClass, si.RecomendedObjectClassScore)
 		End If
 
-		Dim scores = node.Nodes("Scores")
+		Dim scoresNode = node.Nodes("Scores")
 
 		' Scores are rebuilt from scratch on every update.
-		scores.Nodes.Clear()
+		scoresNode.Nodes.Clear()
 
 		If si.Scores IsNot Nothing Then
-			For Each vals In si.Scores
-				scores.Nodes.Add(New SimpleTreeNode(String.Format("{0} - {1}", If(String.IsNullOrEmpty(vals.Key), _
-					"Unclasified", vals.Key), vals.Value)))
-			Next vals
+			For Each classScore In si.Scores
+				scoresNode.Nodes.Add(New SimpleTreeNode(String.Format("{0} - {1}", If(String.IsNullOrEmpty(classScore.Key), _
+					"Unclasified", classScore.Key), classScore.Value)))
+			Next classScore
 		End If
 
 		FillRelevantZones(node.Nodes("Zones"), si)
@@ -1230,78 +1223,14 @@ Partial Public Class MainForm
 	''' </summary>
 	Private Class UsedFeatures
 
-		Private privateDetermineGender As Boolean
 		Public Property DetermineGender() As Boolean
-			Get
-				Return privateDetermineGender
-			End Get
-			Set(ByVal value As Boolean)
-				privateDetermineGender = value
-			End Set
-		End Property
-		Private privateDetectBlink As Boolean
 		Public Property DetectBlink() As Boolean
-			Get
-				Return privateDetectBlink
-			End Get
-			Set(ByVal value As Boolean)
-				privateDetectBlink = value
-			End Set
-		End Property
-		Private privateDetectGlasses As Boolean
 		Public Property DetectGlasses() As Boolean
-			Get
-				Return privateDetectGlasses
-			End Get
-			Set(ByVal value As Boolean)
-				privateDetectGlasses = value
-			End Set
-		End Property
-		Private privateDetectDarkGlasses As Boolean
 		Public Property DetectDarkGlasses() As Boolean
-			Get
-				Return privateDetectDarkGlasses
-			End Get
-			Set(ByVal value As Boolean)
-				privateDetectDarkGlasses = value
-			End Set
-		End Property
-		Private privateDetectMouthOpen As Boolean
 		Public Property DetectMouthOpen() As Boolean
-			Get
-				Return privateDetectMouthOpen
-			End Get
-			Set(ByVal value As Boolean)
-				privateDetectMouthOpen = value
-			End Set
-		End Property
-		Private privateDetermineAge As Boolean
 		Public Property DetermineAge() As Boolean
-			Get
-				Return privateDetermineAge
-			End Get
-			Set(ByVal value As Boolean)
-				privateDetermineAge = value
-			End Set
-		End Property
-		Private privateRecognizeEmotion As Boolean
 		Public Property RecognizeEmotion() As Boolean
-			Get
-				Return privateRecognizeEmotion
-			End Get
-			Set(ByVal value As Boolean)
-				privateRecognizeEmotion = value
-			End Set
-		End Property
-		Private privateRecognizeExpression As Boolean
 		Public Property RecognizeExpression() As Boolean
-			Get
-				Return privateRecognizeExpression
-			End Get
-			Set(ByVal value As Boolean)
-				privateRecognizeExpression = value
-			End Set
-		End Property
 	End Class
 
 #End Region
