@@ -4,7 +4,7 @@ Namespace Forms
 		Private _vscroll As Int32 = 0
 		Private _hscroll As Int32 = 0
 		Private _textSize As SizeF = SizeF.Empty
-		Private privateNodes As NodeCollection
+		Private _nodes As NodeCollection
 
 		Public Sub New()
 			InitializeComponent()
@@ -53,14 +53,14 @@ Namespace Forms
 						Dim ycenter As Single = plusRect.Top + plusRect.Height / 2
 						Dim xcenter As Single = plusRect.X + plusRect.Width / 2
 
-						Dim xyold As Single = Math.Sqrt(1.0 / 2.0)
+						Dim lineOffset As Single = Math.Sqrt(1.0 / 2.0)
 
 						Dim shift As Single = 2
-						g.DrawLine(p, plusRect.Left + w, ycenter + xyold - shift, plusRect.Right - w - xyold, ycenter + xyold - shift)
+						g.DrawLine(p, plusRect.Left + w, ycenter + lineOffset - shift, plusRect.Right - w - lineOffset, ycenter + lineOffset - shift)
 						' The vertical bar is drawn only for collapsed nodes, so an expanded node
 						' shows a minus.
 						If Not node.IsExpanded Then
-							g.DrawLine(p, xcenter, plusRect.Top + h + xyold - shift, xcenter, plusRect.Bottom - h - shift)
+							g.DrawLine(p, xcenter, plusRect.Top + h + lineOffset - shift, xcenter, plusRect.Bottom - h - shift)
 						End If
 					End Using
 				End If
@@ -69,10 +69,10 @@ Namespace Forms
 
 		Public Property Nodes() As NodeCollection
 			Get
-				Return privateNodes
+				Return _nodes
 			End Get
 			Private Set(ByVal value As NodeCollection)
-				privateNodes = value
+				_nodes = value
 			End Set
 		End Property
 
@@ -115,8 +115,8 @@ Namespace Forms
 
 			e.Graphics.TranslateTransform(0 - _hscroll, 0 - _vscroll)
 
-			For Each Node In paintNodeList
-				Node.Paint(Me.Size, e.Graphics, Me.Font, Node.node Is Selected)
+			For Each paintNode In paintNodeList
+				paintNode.Paint(Me.Size, e.Graphics, Me.Font, paintNode.node Is Selected)
 			Next
 		End Sub
 
@@ -182,9 +182,9 @@ Namespace Forms
 
 		Private Function SelectTreeItem(ByVal location As Point) As SimpleTreeNode
 			For Each n In Nodes
-				Dim f = OnMouseDown(n, location)
-				If f IsNot Nothing Then
-					Return f
+				Dim found = OnMouseDown(n, location)
+				If found IsNot Nothing Then
+					Return found
 				End If
 			Next
 
@@ -210,9 +210,9 @@ Namespace Forms
 			' only under expanded nodes.
 			If node.IsExpanded Then
 				For Each n In node.Nodes
-					Dim f = OnMouseDown(n, location)
-					If f IsNot Nothing Then
-						Return f
+					Dim found = OnMouseDown(n, location)
+					If found IsNot Nothing Then
+						Return found
 					End If
 				Next
 			End If
@@ -320,21 +320,19 @@ Namespace Forms
 
 		Private Function MeasureNodes(ByVal g As Graphics, ByVal paintNodes As IEnumerable(Of PaintNode)) As Size
 			Dim textHeight As Int32 = 12
-			Dim plusWidth As SizeF
-			Dim minimum_size As Size = New Size(0, 0)
+			Dim minimumSize As Size = New Size(0, 0)
 
 			' The "Ag" measurement sets the row height and the plus box width; OnFontChanged
 			' clears it.
 			If _textSize.IsEmpty AndAlso g IsNot Nothing Then
 				_textSize = g.MeasureString("Ag", Font)
 			End If
-			plusWidth = _textSize
-			textHeight = CType(Fix(plusWidth.Height), Integer)
+			textHeight = CType(Fix(_textSize.Height), Integer)
 
 			Dim nodeWidth As Int32
 			Dim nodeHeight As Int32
-			Dim padding_left As Int32
-			Dim padding_top As Int32
+			Dim paddingLeft As Int32
+			Dim paddingTop As Int32
 			Dim node As SimpleTreeNode
 			Dim level As Int32
 			Dim nodeMeasurement As SizeF
@@ -342,7 +340,7 @@ Namespace Forms
 			For Each item In paintNodes
 				node = item.node
 				level = item.level
-				nodeMeasurement = plusWidth
+				nodeMeasurement = _textSize
 
 				' An empty measurement means not yet measured, and the Text and Font setters and
 				' OnFontChanged clear it. Nodes without text keep the "Ag" size so they still take a
@@ -358,22 +356,22 @@ Namespace Forms
 
 				' Each level indents by 5 pixels after room for the plus box. Example: textHeight
 				' 13 at level 2 gives 13 + 6 + 10 = 29, and the plus box spans x 16 to 29.
-				padding_left = textHeight + 6 + (level * 5)
+				paddingLeft = textHeight + 6 + (level * 5)
 				' Rows stack in paint order, each top being the previous row's bottom plus 3.
-				padding_top = CType(Fix(Math.Ceiling(3 + minimum_size.Height)), Integer)
-				nodeWidth = CType(Fix(Math.Ceiling(nodeMeasurement.Width + 3)), Integer)
-				nodeHeight = CType(Fix(Math.Ceiling(nodeMeasurement.Height + 3)), Integer)
+				paddingTop = 3 + minimumSize.Height
+				nodeWidth = CInt(Math.Ceiling(nodeMeasurement.Width + 3))
+				nodeHeight = CInt(Math.Ceiling(nodeMeasurement.Height + 3))
 
-				node.Bounds = New Rectangle(padding_left, padding_top, nodeWidth, nodeHeight)
+				node.Bounds = New Rectangle(paddingLeft, paddingTop, nodeWidth, nodeHeight)
 				If node.HasChildren Then
-					node.PlusBounds = New Rectangle(padding_left - textHeight, padding_top, textHeight, nodeHeight)
+					node.PlusBounds = New Rectangle(paddingLeft - textHeight, paddingTop, textHeight, nodeHeight)
 				Else
 					node.PlusBounds = Rectangle.Empty
 				End If
-				minimum_size = New Size(Math.Max(minimum_size.Width, padding_left + nodeWidth), (padding_top + nodeHeight))
+				minimumSize = New Size(Math.Max(minimumSize.Width, paddingLeft + nodeWidth), (paddingTop + nodeHeight))
 			Next
 
-			Return minimum_size
+			Return minimumSize
 		End Function
 
 		''' <summary>
@@ -456,16 +454,16 @@ Namespace Forms
 			Me.New(text, Nothing)
 		End Sub
 
-		Public Sub New(ByVal txt As String, ByVal n As SimpleTreeNode())
+		Public Sub New(ByVal txt As String, ByVal children As SimpleTreeNode())
 			' Nodes is created before any children are added, so their Parent points to this node.
 			Nodes = New NodeCollection(Me)
 			ForeColor = Color.Black
 
 			Text = txt
 
-			If n IsNot Nothing Then
+			If children IsNot Nothing Then
 				Dim node As SimpleTreeNode
-				For Each node In n
+				For Each node In children
 					Nodes.Add(node)
 				Next
 			End If

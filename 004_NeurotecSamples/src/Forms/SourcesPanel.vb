@@ -263,7 +263,7 @@ Public Partial Class SourcesPanel
             End If
         ElseIf column = ColumnTrackingType.Index Then
             _selectedSource.TrackingType = CType(value, NSurveillanceTrackingType)
-        ElseIf e.ColumnIndex = ColumnFormat.Index Then
+        ElseIf column = ColumnFormat.Index Then
             _selectedSource.SetCurrentFormat(CType(value, NMediaFormat))
         End If
     End Sub

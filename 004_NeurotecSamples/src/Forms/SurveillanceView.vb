@@ -20,13 +20,13 @@ Namespace Forms
 		Private Class SceneData
 			Implements IDisposable
 
-			Private privateScene As SceneInfo
+			Private _scene As SceneInfo
 			Public Property Scene() As SceneInfo
 				Get
-					Return privateScene
+					Return _scene
 				End Get
 				Private Set(value As SceneInfo)
-					privateScene = value
+					_scene = value
 				End Set
 			End Property
 
@@ -272,15 +272,12 @@ Namespace Forms
 				Select Case si.Type
 					Case NSurveillanceTrackingType.Faces
 						PaintFacesSubject(g, data, si)
-						Exit Select
 					Case NSurveillanceTrackingType.MotionDetection
 						' Motion subjects vanish as soon as they disappear, while face subjects
 						' keep fading.
 						If Not si.Disappeared Then
 							PaintMotionDetectionSubject(g, data, si)
 						End If
-
-						Exit Select
 				End Select
 			Next
 		End Sub
@@ -306,13 +303,13 @@ Namespace Forms
 						If i > 0 Then
 							' Older segments are fainter. Example: 10 rectangles, segment i = 5
 							' gives 171 * 0.5 = 85.
-							Dim aa As Integer = CInt(Fix(alpha * (i / CSng(c))))
-							Dim ca As Color = Color.FromArgb(aa, col)
-							Dim cp As Point = CalculateCenterOfMass(r1.Rectangle)
-							Using pen As New Pen(ca)
-								g.DrawLine(pen, p, cp)
+							Dim segmentAlpha As Integer = CInt(Fix(alpha * (i / CSng(c))))
+							Dim segmentColor As Color = Color.FromArgb(segmentAlpha, col)
+							Dim center As Point = CalculateCenterOfMass(r1.Rectangle)
+							Using pen As New Pen(segmentColor)
+								g.DrawLine(pen, p, center)
 							End Using
-							p = cp
+							p = center
 						Else
 							' The first rectangle only sets the starting point, so n rectangles
 							' draw n - 1 segments.
@@ -388,7 +385,7 @@ Namespace Forms
 		Private Sub PaintMotionDetectionSubject(g As Graphics, data As SceneData, si As SubjectInfo)
 			Dim scene As SceneInfo = data.Scene
 			Dim selected As Boolean = si Is scene.Selected
-			Dim smthInsideZone As Boolean = si.CurrentZones.Count <> 0
+			Dim insideZone As Boolean = si.CurrentZones.Count <> 0
 			Dim subjectColor As Color = ColorTable(CInt(si.UniqueId Mod ColorTable.Length))
 			Dim col As Color = If(selected, Color.Blue, subjectColor)
 			' A zone violation turns the subject red, but a selected subject stays blue.
@@ -403,12 +400,12 @@ Namespace Forms
 				If alpha > 0 Then
 					Dim rect As Rectangle = r.Rectangle
 					' Any zone membership doubles the line width.
-					PaintRectangle(g, rect, col, CByte(alpha), If(smthInsideZone, 2, 1))
+					PaintRectangle(g, rect, col, CByte(alpha), If(insideZone, 2, 1))
 					If Not String.IsNullOrEmpty(si.RecomendedObjectClass) Then
 						Using font As New Font(Me.Font.FontFamily, 9, FontStyle.Bold)
 							Using brush As New SolidBrush(col)
-								Dim p As String = String.Format("{0}: {1}", si.RecomendedObjectClass, si.RecomendedObjectClassScore)
-								g.DrawString(p, font, brush, CSng(rect.Left), CSng(rect.Top - 14))
+								Dim classText As String = String.Format("{0}: {1}", si.RecomendedObjectClass, si.RecomendedObjectClassScore)
+								g.DrawString(classText, font, brush, rect.Left, rect.Top - 14)
 							End Using
 						End Using
 					End If
@@ -511,7 +508,7 @@ Namespace Forms
 			' scene data.
 			For Each data As SceneData In _sceneData
 				If data.Scene IsNot Nothing AndAlso data.Scene.Source IsNot Nothing Then
-					RemoveHandler CType(data.Scene.Source, NObject).PropertyChanged, AddressOf SourcePropertyChanged
+					RemoveHandler data.Scene.Source.PropertyChanged, AddressOf SourcePropertyChanged
 				End If
 			Next
 			For Each data As SceneData In _sceneData
@@ -524,7 +521,7 @@ Namespace Forms
 					' "Stopped".
 					_sceneData.Add(New SceneData(scene))
 					If scene IsNot Nothing AndAlso scene.Source IsNot Nothing Then
-						AddHandler CType(scene.Source, NObject).PropertyChanged, AddressOf SourcePropertyChanged
+						AddHandler scene.Source.PropertyChanged, AddressOf SourcePropertyChanged
 					End If
 				Next
 			End If
@@ -552,7 +549,7 @@ Namespace Forms
 			End If
 
 			If image IsNot Nothing Then
-				SetViewSize(data, CInt(Fix(CLng(image.Width))), CInt(Fix(CLng(image.Height))))
+				SetViewSize(data, CInt(image.Width), CInt(image.Height))
 			Else
 				' A 1x1 size keeps the scale computation away from zero dimensions.
 				SetViewSize(data, 1, 1)

@@ -27,14 +27,7 @@ Partial Public Class SurveillanceViewGL
 
 #Region "Private fields"
 
-		Private privateScene As SceneInfo
-		Private privateImage As NImage
-		Private privateSourceState As NMediaState
-		Private privateTexture As UInteger
-		Private privateUpdateTexture As Boolean
-		Private privateWidth As Integer
-		Private privateHeight As Integer
-		Private privateTextScale As Double
+		Private _scene As SceneInfo
 
 #End Region
 
@@ -50,75 +43,26 @@ Partial Public Class SurveillanceViewGL
 
 		Public Property Scene As SceneInfo
 			Get
-				Return privateScene
+				Return _scene
 			End Get
 			Private Set(value As SceneInfo)
-				privateScene = value
+				_scene = value
 			End Set
 		End Property
 
 		Public Property Image As NImage
-			Get
-				Return privateImage
-			End Get
-			Set(value As NImage)
-				privateImage = value
-			End Set
-		End Property
 
 		Public Property SourceState As NMediaState
-			Get
-				Return privateSourceState
-			End Get
-			Set(value As NMediaState)
-				privateSourceState = value
-			End Set
-		End Property
 
 		Public Property Texture As UInteger
-			Get
-				Return privateTexture
-			End Get
-			Set(value As UInteger)
-				privateTexture = value
-			End Set
-		End Property
 
 		Public Property UpdateTexture As Boolean
-			Get
-				Return privateUpdateTexture
-			End Get
-			Set(value As Boolean)
-				privateUpdateTexture = value
-			End Set
-		End Property
 
 		Public Property Width As Integer
-			Get
-				Return privateWidth
-			End Get
-			Set(value As Integer)
-				privateWidth = value
-			End Set
-		End Property
 
 		Public Property Height As Integer
-			Get
-				Return privateHeight
-			End Get
-			Set(value As Integer)
-				privateHeight = value
-			End Set
-		End Property
 
 		Public Property TextScale As Double
-			Get
-				Return privateTextScale
-			End Get
-			Set(value As Double)
-				privateTextScale = value
-			End Set
-		End Property
 
 #End Region
 
@@ -161,18 +105,18 @@ Partial Public Class SurveillanceViewGL
 
 #Region "Public constructor"
 
-		Public Sub New(width As Integer, heigth As Integer)
-			_bmp = New Bitmap(width, heigth, Imaging.PixelFormat.Format32bppArgb)
+		Public Sub New(width As Integer, height As Integer)
+			_bmp = New Bitmap(width, height, Imaging.PixelFormat.Format32bppArgb)
 			_graphics = Graphics.FromImage(_bmp)
 			_graphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
 			_width = width
-			_height = heigth
+			_height = height
 			_texture = GL.GenTexture()
 			GL.BindTexture(TextureTarget.Texture2D, _texture)
 			' Nearest filtering because the text texture maps one to one onto control pixels.
 			GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureMinFilter, CInt(TextureMinFilter.Nearest))
 			GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureMagFilter, CInt(TextureMagFilter.Nearest))
-			GL.TexImage2D(TextureTarget.Texture2D, 0, PixelInternalFormat.Rgba8, width, heigth, 0, OpenTK.Graphics.OpenGL.PixelFormat.Rgba, PixelType.UnsignedByte, IntPtr.Zero)
+			GL.TexImage2D(TextureTarget.Texture2D, 0, PixelInternalFormat.Rgba8, width, height, 0, OpenTK.Graphics.OpenGL.PixelFormat.Rgba, PixelType.UnsignedByte, IntPtr.Zero)
 			GL.BindTexture(TextureTarget.Texture2D, 0)
 		End Sub
 
@@ -357,8 +301,7 @@ Partial Public Class SurveillanceViewGL
 
 	Private Shared Function CalculateCenterOfMass(rect As Rectangle) As Point
 		' Midpoint rounded by CInt, which rounds halves to even. Example: 0 to 5 gives 2.
-		Dim p As New Point(CInt((rect.Left + rect.Right) / 2), CInt((rect.Top + rect.Bottom) / 2))
-		Return p
+		Return New Point(CInt((rect.Left + rect.Right) / 2), CInt((rect.Top + rect.Bottom) / 2))
 	End Function
 
 	Private Shared Function IsExpressionOk(expression As NLExpression) As Boolean
@@ -490,7 +433,7 @@ Partial Public Class SurveillanceViewGL
 #Region "Private methods"
 
 	Private Sub PaintScenes()
-		For k As Integer = 0 To _sceneData.Count - 1 Step +1
+		For k As Integer = 0 To _sceneData.Count - 1
 			Dim data As SceneData = _sceneData(k)
 			Dim q As Rectangle = GetQuadrant(k, _sceneData.Count)
 			Dim xscale As Double = 1.0
@@ -508,8 +451,7 @@ Partial Public Class SurveillanceViewGL
 			Dim ox As Double = Math.Round((q.Width - data.Width * scale) / 2.0)
 			Dim oy As Double = Math.Round((q.Height - data.Height * scale) / 2.0)
 
-			Dim bgJpg As Color = BackColor
-			GL.Color3(bgJpg)
+			GL.Color3(BackColor)
 			GL.Rect(q.Left, q.Top, q.Right, q.Bottom)
 
 			GL.PushMatrix()
@@ -580,15 +522,15 @@ Partial Public Class SurveillanceViewGL
 
 	Private Sub PaintScene(data As SceneData)
 		Dim scene As SceneInfo = data.Scene
-		Dim isScrStarted As Boolean = (data.SourceState = NMediaState.Started)
+		Dim isSourceStarted As Boolean = (data.SourceState = NMediaState.Started)
 
 		For Each zoneInfo As ZoneRecord In scene.Zones
 			zoneInfo.PaintZoneGL()
 		Next
 
 		Using font As New Font(Me.Font.FontFamily, 12, FontStyle.Bold)
-			Using brush As New SolidBrush(If(isScrStarted, Color.GreenYellow, Color.Red))
-				If (isScrStarted) Then
+			Using brush As New SolidBrush(If(isSourceStarted, Color.GreenYellow, Color.Red))
+				If (isSourceStarted) Then
 					Dim text As String = String.Empty
 
 					Dim src As NSurveillanceSource = scene.Source
@@ -672,10 +614,10 @@ Partial Public Class SurveillanceViewGL
 	Private Sub PaintFacesSubject(data As SceneData, si As SubjectInfo)
 		Dim scene As SceneInfo = data.Scene
 		Dim alpha As Integer
-		Dim ident As Boolean = (scene.Selected Is si)
+		Dim selected As Boolean = (scene.Selected Is si)
 		' Modulo keeps a subject's color the same on every frame.
 		Dim normalColor As Color = ColorTable(CInt(si.UniqueId Mod ColorTable.Length))
-		Dim paintColor As Color = If(ident, Color.Blue, normalColor)
+		Dim paintColor As Color = If(selected, Color.Blue, normalColor)
 
 		If si.RectanglesInTime.Count > 0 Then
 			Dim tr As TrackedRectangle = si.RectanglesInTime.Last()
@@ -692,23 +634,23 @@ Partial Public Class SurveillanceViewGL
 			If (alpha > 0) AndAlso (si.CurrentAttributes IsNot Nothing) Then
 				Dim r As Rectangle = tr.Rectangle
 				paintColor = Color.FromArgb(alpha, paintColor)
-				PaintRectangle(r, paintColor, paintColor.A, If(ident, 3, 2))
+				PaintRectangle(r, paintColor, paintColor.A, If(selected, 3, 2))
 
 				Using font As New Font(Me.Font.FontFamily, 14.0F, FontStyle.Bold)
 					Using brush As New SolidBrush(paintColor)
-						Dim s As String
+						Dim attributesString As String
 
 						If si.LastDetailedAttributes IsNot Nothing Then
-							s = GetAttributesString(si.LastDetailedAttributes)
+							attributesString = GetAttributesString(si.LastDetailedAttributes)
 						Else
-							s = Nothing
+							attributesString = Nothing
 						End If
 
-						If Not String.IsNullOrEmpty(s) Then
-							Dim size As SizeF = _textRenderer.MeasureString(s, font)
+						If Not String.IsNullOrEmpty(attributesString) Then
+							Dim size As SizeF = _textRenderer.MeasureString(attributesString, font)
 							Dim x As Single = r.Left + r.Width / 2.0F - size.Width / 2.0F
 							Dim y As Single = r.Top - size.Height - 5
-							_textRenderer.DrawString(s, font, brush, x, y)
+							_textRenderer.DrawString(attributesString, font, brush, x, y)
 						End If
 
 						If Not String.IsNullOrEmpty(si.UserId) Then
@@ -746,13 +688,13 @@ Partial Public Class SurveillanceViewGL
 
 	Private Sub PaintMotionDetectionSubject(data As SceneData, si As SubjectInfo)
 		Dim scene As SceneInfo = data.Scene
-		Dim ident As Boolean = (si Is scene.Selected)
-		Dim alert As Boolean = (si.CurrentZones.Count <> 0)
+		Dim selected As Boolean = (si Is scene.Selected)
+		Dim insideZone As Boolean = (si.CurrentZones.Count <> 0)
 		Dim normalColor As Color = ColorTable(CInt(si.UniqueId Mod ColorTable.Length))
-		Dim paintColor As Color = If(ident, Color.Blue, normalColor)
+		Dim paintColor As Color = If(selected, Color.Blue, normalColor)
 
 		' A zone violation turns the box red unless the subject is selected, which stays blue.
-		If (Not si.ZoneViolationString Is Nothing) AndAlso Not ident Then
+		If (Not si.ZoneViolationString Is Nothing) AndAlso Not selected Then
 			paintColor = Color.Red
 		End If
 
@@ -766,7 +708,7 @@ Partial Public Class SurveillanceViewGL
 
 			If alpha > 0 Then
 				Dim r As Rectangle = tr.Rectangle
-				PaintRectangle(r, paintColor, CByte(alpha), If(alert, 2, 1))
+				PaintRectangle(r, paintColor, CByte(alpha), If(insideZone, 2, 1))
 
 				If Not String.IsNullOrEmpty(si.RecomendedObjectClass) Then
 					Using font As New Font(Me.Font.FontFamily, 9.0F, FontStyle.Bold)
@@ -950,7 +892,7 @@ Partial Public Class SurveillanceViewGL
 		End If
 
 		If image IsNot Nothing Then
-			SetViewSize(data, CInt(Fix(image.Width)), CInt(Fix(image.Height)))
+			SetViewSize(data, CInt(image.Width), CInt(image.Height))
 		Else
 			SetViewSize(data, 1, 1)
 		End If
