@@ -6,7 +6,7 @@ Partial Class MainForm
 	''' </summary>
 	''' <param name="disposing"></param>
 	Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-		If (disposing AndAlso (Not (components) Is Nothing)) Then
+		If disposing AndAlso components IsNot Nothing Then
 			components.Dispose()
 		End If
 		MyBase.Dispose(disposing)

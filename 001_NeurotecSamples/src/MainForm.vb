@@ -61,7 +61,7 @@ Partial Public Class MainForm
 	''' <summary>
 	''' Runs if selected tab has changed on current application
 	''' </summary>
-	Private Sub TabControlerSelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles mainTabControl.SelectedIndexChanged
+	Private Sub MainTabControlSelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles mainTabControl.SelectedIndexChanged
 		Try
 			' The old tab is closed before the new tab is looked up and opened.
 			_selectedSurveillanceTab.OnTabClosing()
@@ -99,8 +99,8 @@ Partial Public Class MainForm
 	''' </summary>
 	Private Sub MainFormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
 		Try
-			If (Not (_surveillance) Is Nothing) Then
-				If (_surveillance.IsRunning) Then
+			If _surveillance IsNot Nothing Then
+				If _surveillance.IsRunning Then
 					' A running engine is stopped before it is disposed.
 					_surveillance.[Stop]()
 				End If
