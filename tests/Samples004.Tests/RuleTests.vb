@@ -107,4 +107,21 @@ Public Class RuleTests
 		Dim zones As ZoneRecord() = CType(New XmlSerializer(GetType(ZoneRecord())).Deserialize(New StringReader("<ArrayOfZoneRecord><ZoneRecord Id=""a""><Point X=""1"" Y=""2""/></ZoneRecord><ZoneRecord Id=""b""/></ArrayOfZoneRecord>")), ZoneRecord())
 		Assert.Equal({"a", "b"}, zones.Select(Function(z) z.Id))
 	End Sub
+
+	<Fact>
+	Public Sub AScrolledTreeSelectsTheRowUnderTheMouse()
+		Using form As New Form(), tree As New SimpleTreeView() With {.Size = New Size(200, 60)}
+			For i As Integer = 0 To 9
+				tree.Nodes.Add(New SimpleTreeNode("Subject " & i))
+			Next
+			form.Controls.Add(tree)
+			form.Show()
+			tree.Refresh()
+			tree.AutoScrollPosition = New Point(0, tree.Nodes(5).Bounds.Top)
+			tree.Refresh()
+			Dim mouseDown = GetType(SimpleTreeView).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing, {GetType(MouseEventArgs)}, Nothing)
+			mouseDown.Invoke(tree, {New MouseEventArgs(MouseButtons.Left, 1, 20, 5, 0)})
+			Assert.Same(tree.Nodes(5), tree.Selected)
+		End Using
+	End Sub
 End Class

@@ -85,11 +85,6 @@ Namespace Forms
 		Protected Overrides Sub OnScroll(ByVal se As System.Windows.Forms.ScrollEventArgs)
 			MyBase.OnScroll(se)
 
-			If se.ScrollOrientation = ScrollOrientation.HorizontalScroll Then
-				_hscroll = se.NewValue
-			Else
-				_vscroll = se.NewValue
-			End If
 			Invalidate()
 			' Update repaints at once so the view follows the scroll bar while dragging.
 			Update()
@@ -103,6 +98,10 @@ Namespace Forms
 			' Measuring on every paint rewrites Bounds and PlusBounds of every visible node; hit
 			' testing uses the layout from the last paint.
 			AutoScrollMinSize = MeasureNodes(e.Graphics, paintNodeList)
+			' The offsets are read from the scroll position: Mono raises every scroll as horizontal
+			' and before the bar moves.
+			_hscroll = -AutoScrollPosition.X
+			_vscroll = -AutoScrollPosition.Y
 			' Offsets are dropped when the content fits, so an old scroll position does not leave
 			' the tree shifted.
 			If Me.Size.Width >= AutoScrollMinSize.Width Then
